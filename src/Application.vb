@@ -83,7 +83,7 @@ Public Class Application
             ' CodeBase names the assembly file itself; GetDirectoryName strips the file name
             ' and leaves its folder.
             Return System.IO.Path.GetDirectoryName( _
-                           System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
+                           System.Reflection.Assembly.GetExecutingAssembly.Location)
         End Get
     End Property
 
@@ -144,7 +144,7 @@ Public Class Application
     ''' caller.
     ''' </summary>
     Public Shared Sub Log()
-        Dim fs As FileStream = New FileStream(Path.Combine(WinAPI.GetSpecialFolderPath(5), "CryptoCardLog.txt"), FileMode.Create)
+        Dim fs As FileStream = New FileStream(System.IO.Path.Combine(WinAPI.GetSpecialFolderPath(5), "CryptoCardLog.txt"), FileMode.Create)
         Dim sw As StreamWriter = New StreamWriter(fs)
         sw.WriteLine("Log:")
         sw.Close()
@@ -154,7 +154,7 @@ Public Class Application
     Public Shared Sub Log(ByVal message As String)
         ' Each call opens, writes and closes the file, so no text stays buffered between
         ' calls. FileMode.Append creates the file if it is missing.
-        Dim fs As FileStream = New FileStream(Path.Combine(WinAPI.GetSpecialFolderPath(5), "CryptoCardLog.txt"), FileMode.Append)
+        Dim fs As FileStream = New FileStream(System.IO.Path.Combine(WinAPI.GetSpecialFolderPath(5), "CryptoCardLog.txt"), FileMode.Append)
         Dim sw As StreamWriter = New StreamWriter(fs)
         sw.WriteLine(message)
         sw.Close()

@@ -111,7 +111,7 @@ Public Class ApplicationStyleSheet
     ''' separate If rather than ElseIf, so a control that matches more than one type gets each
     ''' matching block, and the last one wins. A control of any other type is left unchanged.
     ''' </summary>
-    Public Shared Sub ApplyStyle(ByVal control As Control)
+    Public Shared Sub ApplyStyle(ByVal control As Windows.Forms.Control)
         If TypeOf control Is TreeView Then
             control.Font = ApplicationStyleSheet.TreeFont
             control.ForeColor = ApplicationStyleSheet.TreeForeColor

@@ -76,7 +76,8 @@ Public Class AuthenticationDialog
     _KeyPad.Visible = Not Settings.CurrentSettings.ShowSipOnAuthentication
     ' Reloaded on every open, so a file picked in a cancelled session is dropped.
     _CurrentKeyCardPath = Settings.CurrentSettings.KeyCardPath
-    KeyCardText.Text = Path.GetFileNameWithoutExtension(_CurrentKeyCardPath)
+    KeyCardText.Text = System.IO.Path.GetFileNameWithoutExtension(_CurrentKeyCardPath)
+    UpdateLayout()
     PasswordText.Focus()
   End Sub
 
@@ -130,7 +131,7 @@ Public Class AuthenticationDialog
     End If
     openFileDialog.Dispose()
     _CurrentKeyCardPath = openFileDialog.FileName
-    KeyCardText.Text = Path.GetFileNameWithoutExtension(_CurrentKeyCardPath)
+    KeyCardText.Text = System.IO.Path.GetFileNameWithoutExtension(_CurrentKeyCardPath)
   End Sub
 
   Protected Sub _KeyPad_ButtonClick(ByVal sender As Object, ByVal e As KeyPad.ButtonClickEventArgs) Handles _KeyPad.ButtonClick

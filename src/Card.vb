@@ -120,7 +120,7 @@ Inherits CardHeader
         
         Select Case newCard._Version
           Case CardVersion.CryptoCard2
-            If newCard._KeyCardId.Equals(keyCard.Key) Then
+            If Not newCard._KeyCardId.Equals(keyCard.Id) Then
               Throw New InvalidKeyCardException()
             End If     
         End Select

@@ -206,6 +206,8 @@ Public Partial Class CardEditor
         ' A new event handler is given whether or not
         ' we're reading or editing.
         Me._SuspendLayout = False
+        Me._SkipNextLayout = False
+        Me.UpdateLayout()
 
         FormTracker.Track(Me)
         ' Dispose removes this handler. Without that, a disposed editor would still receive
@@ -276,7 +278,7 @@ Public Partial Class CardEditor
     ''' Rebuilds the existing pages in place to match the current mode and the card's fields.
     ''' </summary>
     Protected Sub RebuildEditor()
-        Dim ctl As Control
+        Dim ctl As Windows.Forms.Control
         For Each ctl In Me._Tab.Controls
             If TypeOf ctl Is Page Then
                 Dim page As Page = CType(ctl, Page)
@@ -305,7 +307,7 @@ Public Partial Class CardEditor
     Protected Sub PopulateCurrentCard()
         Me._Card.Encrypted = Me._EncryptedButton.Pushed
 
-        Dim ctl As Control
+        Dim ctl As Windows.Forms.Control
         For Each ctl In Me._Tab.Controls
             If TypeOf ctl Is Page Then
                 Dim page As Page = CType(ctl, Page)

@@ -120,3 +120,25 @@ Public Class DynamicField
 	End Property
 #End Region
 End Class
+
+''' <summary>
+''' The static and dynamic fields of a card, in the order they are saved.
+''' </summary>
+Public Class CardFieldCollection
+	Inherits CollectionBase
+
+	Public Sub Add(ByVal field As CardField)
+		Me.InnerList.Add(field)
+	End Sub
+
+	Public Sub Remove(ByVal field As CardField)
+		Me.InnerList.Remove(field)
+	End Sub
+
+	Default Public ReadOnly Property Item(ByVal index As Integer) As CardField
+		Get
+			Return CType(Me.InnerList(index), CardField)
+		End Get
+	End Property
+
+End Class

@@ -100,7 +100,7 @@ Partial Public Class CheckForUpdatesDialog
           Dim newAnnouncement As New Announcement
           ' The date must match yyyyMMdd exactly. Any other form throws and ends the list at
           ' this item.
-          newAnnouncement.Date = DateTime.ParseExact(document.CurrentNode.Attributes("date").Value, "yyyyMMdd", Globalization.CultureInfo.InvariantCulture)
+          newAnnouncement.Date = DateTime.ParseExact(document.CurrentNode.Attributes("date").Value, "yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
           newAnnouncement.Text = document.CurrentNode.InnerText
           announcementList.Add(newAnnouncement)
 
@@ -124,7 +124,7 @@ Partial Public Class CheckForUpdatesDialog
     ' Each item is written as its short date in the current culture, " - ", its text, then a
     ' blank line.
     For Each item As Announcement In announcementList
-      newsWriter.Write(item.Date.ToString("d", Globalization.CultureInfo.CurrentCulture))
+      newsWriter.Write(item.Date.ToString("d", System.Globalization.CultureInfo.CurrentCulture))
       newsWriter.Write(" - ")
       newsWriter.Write(item.Text)
       newsWriter.WriteLine()

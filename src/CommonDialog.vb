@@ -230,7 +230,7 @@ Public Class CommonDialog
     ''' Recurses through the whole control tree, so nested containers and their children are styled
     ''' too.
     ''' </summary>
-    Protected Sub UpdateControl(ByVal control As Control)
+    Protected Sub UpdateControl(ByVal control As Windows.Forms.Control)
         If Me._ApplyStyleSheet Then
             ApplicationStyleSheet.ApplyStyle(control)
         End If
@@ -251,7 +251,7 @@ Public Class CommonDialog
             control.ContextMenu = New TextBoxContextMenu(CType(control, TextBox))
         End If
 
-        Dim childControl As Control
+        Dim childControl As Windows.Forms.Control
         For Each childControl In control.Controls
             Me.UpdateControl(childControl)
         Next

@@ -93,3 +93,31 @@ Public Class CommonDialogButton
     End Property
 
 End Class
+
+''' <summary>
+''' The header buttons of a CommonDialog. ButtonAdded and ButtonRemoved let the dialog follow each
+''' button's changes while it is in the collection.
+''' </summary>
+Public Class CommonDialogButtonCollection
+    Inherits CollectionBase
+
+    Event ButtonAdded(ByVal button As CommonDialogButton)
+    Event ButtonRemoved(ByVal button As CommonDialogButton)
+
+    Public Function Add(ByVal button As CommonDialogButton) As Integer
+        Return Me.List.Add(button)
+    End Function
+
+    Public Function IndexOf(ByVal button As CommonDialogButton) As Integer
+        Return Me.List.IndexOf(button)
+    End Function
+
+    Protected Overrides Sub OnInsertComplete(ByVal index As Integer, ByVal value As Object)
+        RaiseEvent ButtonAdded(CType(value, CommonDialogButton))
+    End Sub
+
+    Protected Overrides Sub OnRemoveComplete(ByVal index As Integer, ByVal value As Object)
+        RaiseEvent ButtonRemoved(CType(value, CommonDialogButton))
+    End Sub
+
+End Class

@@ -84,7 +84,7 @@ Public Class CreateCardDialog
 		' The list and the image list are rebuilt on each initialization, so entries are not
 		' duplicated.
 		ListView.Items.Clear()
-		For Each Template As Interop.CoreDll.Template In Application.TemplateBuffer.TemplateIndex
+		For Each Template As Template In Application.TemplateBuffer.TemplateIndex
 			ListViewIcons.Images.Add(Template.Icon)
 
 			' The index of the icon just added pairs each item with its own template icon.

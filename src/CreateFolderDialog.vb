@@ -57,7 +57,7 @@ Public Class CreateFolderDialog
         Dim i As Integer = 1
 
         Do While System.IO.Directory.Exists(System.IO.Path.Combine(_ParentFolder.FullName, name))
-            name = ResourceManager.GetString("Constant.0007", i.ToString(Globalization.CultureInfo.InvariantCulture))
+            name = ResourceManager.GetString("Constant.0007", i.ToString(System.Globalization.CultureInfo.InvariantCulture))
             i = i + 1
         Loop
 

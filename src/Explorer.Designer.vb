@@ -15,6 +15,7 @@ Partial Class Explorer
 
       ' Unhook the authentication changed event.
       RemoveHandler Authentication.AuthenticationChanged, AddressOf AuthenticationChangedHandler
+      RemoveHandler TimeOutTracker.TimeOut, AddressOf TimeOutHandler
 
       ' Stop the power tracker.
       PowerTracker.StopTracking()

@@ -59,6 +59,9 @@ Public Class Explorer
     ' Hook the power on event.
     AddHandler PowerTracker.PowerOn, AddressOf PowerOnHandler
 
+    ' Hook the time-out event.
+    AddHandler TimeOutTracker.TimeOut, AddressOf TimeOutHandler
+
     ' Initialize settings.
     Tree.ShowLines = Settings.CurrentSettings.ShowTreeLines    ' Set the option.
 
@@ -335,6 +338,9 @@ Public Class Explorer
     ToolBar.Buttons.Add(FindButton)
     ToolBar.Buttons.Add(AuthenticateButton)
     ToolBar.Buttons.Add(CheckForUpdatesButton)
+
+    ' The toolbar takes the top of the client area, so the tree starts below it.
+    Tree.Top = ToolBar.Height
   End Sub
 
 #End Region ' End tool Bar Creation.
@@ -945,7 +951,7 @@ Public Class Explorer
     Tree.Focus()
 
     ' Check the name.
-    If Path.IsValidFileName(dialog.Name) Then Exit Sub
+    If Not Path.IsValidFileName(dialog.Name) Then Exit Sub
 
     ' Move the item to its new location.
     Try
@@ -987,7 +993,7 @@ Public Class Explorer
     Tree.Focus()
 
     ' Check the name.
-    If Path.IsValidFileName(dialog.Name) Then Exit Sub
+    If Not Path.IsValidFileName(dialog.Name) Then Exit Sub
 
     ' Move the item to its new location.
     Try
@@ -1441,10 +1447,10 @@ Public Class Explorer
     ' Check to see if the InputPanel is enabled.
     If SIP.Enabled Then
       ' Adjust the size of the treeview based on the location of the SIP.
-      Tree.Size = New Size(ClientSize.Width, ClientSize.Height - SIP.Bounds.Height)
+      Tree.Size = New Size(ClientSize.Width, ClientSize.Height - Tree.Top - SIP.Bounds.Height)
     Else
       ' Set the size of the treeview to fill the form.
-      Tree.Size = New Size(ClientSize.Width, ClientSize.Height)
+      Tree.Size = New Size(ClientSize.Width, ClientSize.Height - Tree.Top)
     End If
   End Sub
 

@@ -209,7 +209,7 @@ Public Class KeyCard
 
             stream = New FileStream(Me._Path, FileMode.Create)
 
-            stream.Write(sHeader.ToArray())
+            stream.Write(sHeader.ToArray(), 0, CInt(sHeader.Length))
 
             Select Case Me._EncryptionAlgorithm
 

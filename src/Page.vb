@@ -25,6 +25,18 @@ Public Class PageLine
     Public CardField As CardField
 End Class
 
+''' <summary>
+''' The lines of a page, in the order Build lays them out.
+''' </summary>
+Public Class PageLineCollection
+    Inherits CollectionBase
+
+    Public Sub Add(ByVal line As PageLine)
+        Me.InnerList.Add(line)
+    End Sub
+
+End Class
+
 Public Class Page
     Inherits TabControl.TabPage
 

@@ -44,6 +44,7 @@ Public Class PowerTracker
 	''' A class, so it is passed to CreateMsgQueue by reference. dwSize is 20, five 4-byte
 	''' fields. The queue holds up to 20 messages of up to 100 bytes each.
 	''' </summary>
+	<StructLayout(LayoutKind.Sequential)> _
 	Protected Class MSGQUEUEOPTIONS
 		Public dwSize As Integer
 		Public dwFlags As Integer

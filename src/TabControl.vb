@@ -202,7 +202,7 @@ Public Class TabControl
     ''' </summary>
     ''' 
     Public Sub FocusFirstPage()
-        Dim c As Control
+        Dim c As Windows.Forms.Control
         Dim page As TabPage
 
         ' The first TabPage in Controls order is chosen. If there are none, _CurrentPage keeps
@@ -223,7 +223,7 @@ Public Class TabControl
     ''' </summary>
     ''' <param name="control">the control to be show</param>
     ''' 
-    Public Sub EnsureVisible(ByVal control As Control)
+    Public Sub EnsureVisible(ByVal control As Windows.Forms.Control)
         ' -(_CurrentPage.Top - HEADER_HEIGHT) is the current scroll offset, and control
         ' coordinates are taken relative to the current page. For example, a page Top of -28
         ' means an offset of 50, so a control with Top 30 scrolls to 30. _CurrentPage must be
@@ -245,7 +245,7 @@ Public Class TabControl
     ''' </summary>
     ''' 
     Protected Sub SetCurrentPage()
-        Dim c As Control
+        Dim c As Windows.Forms.Control
         Dim page As TabPage
         '' Make current page visible and all other invisible
         For Each c In Me.Controls
@@ -636,7 +636,7 @@ Public Class TabControl
                     If (e.X > (ClientSize.Width - CONTEXT_MENU_ICON_WIDTH)) Then
                         _ContextMenu.Show(Me, New System.Drawing.Point(e.X, e.Y))
                     Else
-                        Dim c As Control
+                        Dim c As Windows.Forms.Control
                         Dim page As TabPage
                         Dim tabRect As Rectangle
                         For Each c In _TabControl.Controls
@@ -677,7 +677,7 @@ Public Class TabControl
             ' titles, including tabs too far right to be drawn.
             _ContextMenu.MenuItems.Clear()
 
-            Dim c As Control
+            Dim c As Windows.Forms.Control
             Dim menuItem As TabMenuItem
             Dim page As TabPage
             For Each c In _TabControl.Controls

@@ -123,3 +123,27 @@ Public Class TemplateField
   End Property
 
 End Class
+
+''' <summary>
+''' The fields of a template page, found by their Name.
+''' </summary>
+Public Class TemplateFieldCollection
+  Inherits CollectionBase
+
+  Public Sub Add(ByVal field As TemplateField)
+    Me.InnerList.Add(field)
+  End Sub
+
+  ''' <summary>
+  ''' Nothing when the page has no field of this name.
+  ''' </summary>
+  Default Public ReadOnly Property Item(ByVal name As String) As TemplateField
+    Get
+      For Each field As TemplateField In Me.InnerList
+        If field.Name = name Then Return field
+      Next
+      Return Nothing
+    End Get
+  End Property
+
+End Class

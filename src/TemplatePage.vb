@@ -32,3 +32,21 @@ Public Class TemplatePage
   End Property
 
 End Class
+
+''' <summary>
+''' The pages of a template, in file order.
+''' </summary>
+Public Class TemplatePageCollection
+  Inherits CollectionBase
+
+  Public Sub Add(ByVal page As TemplatePage)
+    Me.InnerList.Add(page)
+  End Sub
+
+  Default Public ReadOnly Property Item(ByVal index As Integer) As TemplatePage
+    Get
+      Return CType(Me.InnerList(index), TemplatePage)
+    End Get
+  End Property
+
+End Class

@@ -7,8 +7,8 @@ Partial Class WelcomeDialog
 
     Protected WithEvents MainMenu As MainMenu
 
-    Protected WithEvents Description1Label As Label
-    Protected WithEvents Description2Label As Label
+    Protected WithEvents Description1Label As Windows.Forms.Label
+    Protected WithEvents Description2Label As Windows.Forms.Label
 
 #Region "Windows Form Designer generated code"
 
