@@ -55,6 +55,8 @@ Public Class Explorer
 
     ' Hook the authentication changed event.
     AddHandler Authentication.AuthenticationChanged, AddressOf AuthenticationChangedHandler
+    ' The first-run setup may have logged on before this form existed.
+    AuthenticationChangedHandler()
 
     ' Hook the power on event.
     AddHandler PowerTracker.PowerOn, AddressOf PowerOnHandler

@@ -194,7 +194,7 @@ Public Class PowerTracker
 
 	Protected Declare Function CreateMsgQueue Lib "coredll" (ByVal Name As String, ByVal Options As PowerTracker.MSGQUEUEOPTIONS) As IntPtr
 	Protected Declare Function ReadMsgQueue Lib "coredll" (ByVal hMsgQ As IntPtr, ByVal lpBuffer() As Byte, ByVal cbBufferSize As Integer, ByRef lpNumberOfBytesRead As Integer, ByVal dwTimeout As Integer, ByRef pdwFlags As Integer) As Boolean
-	Protected Declare Function CreateEvent Lib "coredll" (ByVal dwReserved1 As Integer, ByVal bManualReset As Boolean, ByVal bInitialState As Boolean, ByVal Name As String) As IntPtr
+	Protected Declare Function CreateEvent Lib "coredll" (ByVal dwReserved1 As Integer, ByVal bManualReset As Boolean, ByVal bInitialState As Boolean, <MarshalAs(UnmanagedType.LPStr)> ByVal Name As String) As IntPtr
 	Protected Declare Function EventModify Lib "coredll" (ByVal hEvent As IntPtr, ByVal func As Integer) As Boolean
 	Protected Declare Function CloseHanlde Lib "coredll" Alias "CloseHandle" (ByVal h As IntPtr) As Boolean
 	Protected Declare Function RequestPowerNotifications Lib "coredll" (ByVal hMsgQ As IntPtr, ByVal Flags As PowerTracker.PowerEventType) As IntPtr

@@ -33,7 +33,7 @@ Public Class Settings
     Protected _ExecuteSetup As Boolean = True
     Protected _LogOffOnPower As Boolean = False
     Protected _LogOffTimeOut As Integer = 0
-    Protected _ShowAuthentication As Boolean = True
+    Protected _ShowAuthentication As Boolean = False
     Protected _ShowSipOnAuthentication As Boolean = False
     Protected _KeyCardPath As String = ""
     Protected _HomeFolder As String = Application.DefaultHomeFolder

@@ -1,0 +1,109 @@
+Imports System.Reflection
+
+''' <summary>
+''' Plays the user for the tests. A timer that ticks inside the program's modal loops answers its
+''' message boxes, recording their texts, and hands each dialog that opens to the next queued step.
+''' NewProfile gives each test an empty user profile: no settings, a new home folder, logged off.
+''' </summary>
+Public Class Desktop
+
+    Protected Shared _Timer As Timer = Nothing
+    Protected Shared _Answers As New Queue(Of DialogResult)
+    Protected Shared _Steps As New Queue(Of KeyValuePair(Of Type, Action(Of Form)))
+    Protected Shared _Handled As New List(Of Form)
+
+    ''' <summary>
+    ''' The texts of the message boxes shown since NewProfile, in order.
+    ''' </summary>
+    Public Shared ReadOnly Messages As New List(Of String)
+
+    Public Shared Function NewProfile() As String
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\Jalmetra", False)
+        Settings.Load()
+        Dim home As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "cards-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(home)
+        Settings.CurrentSettings.HomeFolder = home
+        Settings.CurrentSettings.ExecuteSetup = False
+        If Authentication.Authenticated Then Authentication.LogOff()
+        Messages.Clear()
+        _Answers.Clear()
+        _Steps.Clear()
+        _Handled.Clear()
+        If _Timer Is Nothing Then
+            _Timer = New Timer
+            _Timer.Interval = 50
+            AddHandler _Timer.Tick, AddressOf TickHandler
+        End If
+        _Timer.Enabled = True
+        Return home
+    End Function
+
+    ''' <summary>
+    ''' How the next message boxes are answered; an unanswered one is closed with OK.
+    ''' </summary>
+    Public Shared Sub Answer(ByVal ParamArray results() As DialogResult)
+        For Each result As DialogResult In results
+            _Answers.Enqueue(result)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The next form of type T that opens is handed to the action, which fills it and sets its
+    ''' DialogResult to close it.
+    ''' </summary>
+    Public Shared Sub OnShown(Of T As Form)(ByVal action As Action(Of T))
+        _Steps.Enqueue(New KeyValuePair(Of Type, Action(Of Form))(GetType(T), Sub(f) action(CType(f, T))))
+    End Sub
+
+    ''' <summary>
+    ''' True when every queued step has run.
+    ''' </summary>
+    Public Shared ReadOnly Property Done() As Boolean
+        Get
+            Return _Steps.Count = 0
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' A control of a form, by the name of its Protected WithEvents field.
+    ''' </summary>
+    Public Shared Function Part(Of T)(ByVal owner As Object, ByVal name As String) As T
+        Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+        Dim type As Type = owner.GetType()
+        Do While type IsNot Nothing
+            Dim prop As PropertyInfo = type.GetProperty(name, flags Or BindingFlags.DeclaredOnly)
+            If prop IsNot Nothing Then Return CType(prop.GetValue(owner, Nothing), T)
+            Dim field As FieldInfo = type.GetField(name, flags Or BindingFlags.DeclaredOnly)
+            If field IsNot Nothing Then Return CType(field.GetValue(owner), T)
+            type = type.BaseType
+        Loop
+        Throw New ArgumentException(name)
+    End Function
+
+    ''' <summary>
+    ''' Lets the program's own queued window messages and timers run for a while.
+    ''' </summary>
+    Public Shared Sub Wait(ByVal milliseconds As Integer)
+        Dim until As DateTime = DateTime.Now.AddMilliseconds(milliseconds)
+        Do While DateTime.Now < until
+            System.Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
+    Protected Shared Sub TickHandler(ByVal sender As Object, ByVal e As EventArgs)
+        For Each form As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
+            If _Handled.Contains(form) OrElse Not form.Visible Then Continue For
+            If form.GetType().Name = "MessageBoxForm" Then
+                _Handled.Add(form)
+                Messages.Add(CStr(form.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form)))
+                form.DialogResult = If(_Answers.Count > 0, _Answers.Dequeue(), DialogResult.OK)
+            ElseIf _Steps.Count > 0 AndAlso _Steps.Peek().Key.IsInstanceOfType(form) Then
+                ' Run outside this tick, so the message boxes the step leads to are answered too.
+                ' A dialog that stays open, after a refused accept, takes the next step as well.
+                form.BeginInvoke(_Steps.Dequeue().Value, form)
+            End If
+        Next
+    End Sub
+
+End Class
