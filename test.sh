@@ -1,6 +1,7 @@
 #!/usr/bin/env bash
-# Builds everything (installing what is missing) and runs all tests under Xvfb, each run with a
-# new, empty user profile (registry and documents folder).
+# Builds everything (installing what is missing) and runs all tests under Xvfb, on a new, empty
+# user profile (registry and documents folder), with the stand-ins of stubs/ in place:
+# COREDLL_POWER_FILE is the file that wakes the device, BROWSER_LOG what the browser got.
 set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
 bash "$here/build.sh"
@@ -12,6 +13,7 @@ trap 'rm -rf "$profile"' EXIT
 
 rc=0
 HOME="$profile" MONO_IOMAP=all COREDLL_POWER_FILE="$profile/power-on" \
+  BROWSER_LOG="$profile/browser.log" PATH="$here/stubs/browser:$PATH" \
   xvfb-run -a -s "-screen 0 1024x768x24" \
   mono "$console" "$tests" --work="$profile" --noheader --inprocess || rc=$?
 
