@@ -243,6 +243,8 @@ Public Partial Class CardEditor
         Me._Tab.SuspendLayout = True
         Me._Tab.Location = New Point(0, HEADER_HEIGHT)
         Me._Tab.BackColor = ApplicationStyleSheet.CardBackColor
+        ' Page.Build draws through a handle of its own, which must sit under the tab's handle.
+        Me._Tab.CreateControl()
 
         ' Set up the pages.
         Dim page As Page
