@@ -16,6 +16,7 @@ Partial Class Explorer
       ' Unhook the authentication changed event.
       RemoveHandler Authentication.AuthenticationChanged, AddressOf AuthenticationChangedHandler
       RemoveHandler TimeOutTracker.TimeOut, AddressOf TimeOutHandler
+      RemoveHandler PowerTracker.PowerOn, AddressOf PowerOnHandler
 
       ' Stop the power tracker.
       PowerTracker.StopTracking()

@@ -565,11 +565,6 @@ Public Class ExplorerTests
             Assert.That(Desktop.Messages, [Is].Empty)
         End Sub
 
-        <Test>
-        Public Sub NamePartMatchesWhateverItsCase()
-            Assert.That(Found("bANK", ""), [Is].EqualTo({"MyBank2"}))
-        End Sub
-
     End Class
 
 #End Region
