@@ -14,7 +14,7 @@ trap 'rm -rf "$profile"' EXIT
 rc=0
 HOME="$profile" MONO_IOMAP=all COREDLL_POWER_FILE="$profile/power-on" \
   BROWSER_LOG="$profile/browser.log" PATH="$here/stubs/browser:$PATH" \
-  xvfb-run -a -s "-screen 0 1024x768x24" \
+  timeout 1200 xvfb-run -a -s "-screen 0 1024x768x24" \
   mono "$console" "$tests" --work="$profile" --noheader --inprocess || rc=$?
 
 # One plain closing line: "N passed, N failed".
