@@ -97,7 +97,7 @@ Public Class Main
 
 		' Outside the Try, so editor errors are not turned into the load-failure message.
 		Editor = New CardEditor()
-		Editor.ExecuteDialog(owner, CardEditor.CardEditorMode.Reading, Card, Nothing)
+		Editor.ExecuteDialog(owner, CardEditor.CardEditorMode.Reading, Card, path)
 	End Sub
 
 End Class

@@ -58,6 +58,35 @@ Public Class CardTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The program's start, whose ReadCard opens the card given as the one command-line argument.
+    ''' </summary>
+    Protected Class Start
+        Inherits Main
+
+        Public Shared Sub Open(ByVal path As String)
+            ReadCard(Nothing, path)
+        End Sub
+    End Class
+
+    <Test>
+    Public Sub CardGivenAtStartIsReadAndAnEditThereIsSavedToItsFile()
+        Dim keyCard As KeyCard = CardFiles.LogOn(_Home)
+        Dim path As String = CardFiles.SaveCard(_Home, keyCard, "Title", "Bank")
+        CardFiles.OnShown(Of CardEditor)(Sub(f)
+                                             f.GetType().GetMethod("SwitchToEdit", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, Nothing)
+                                             FieldControl(f, "UserName").Text = "bob"
+                                             f.DialogResult = DialogResult.OK
+                                         End Sub)
+        Using leftovers As New ExplorerTests.Leftovers(GetType(CardEditor))
+            Start.Open(path)
+            Assert.That(leftovers.Found, [Is].Empty)
+        End Using
+
+        Assert.That(Desktop.Messages, [Is].Empty)
+        Assert.That(CardFiles.Value(Card.Open(path, keyCard), "UserName"), [Is].EqualTo("bob"))
+    End Sub
+
     <Test>
     Public Sub EditCardSavesToTheSameFileAndTheLockButtonEncryptsIt()
         Dim keyCard As KeyCard = CardFiles.LogOn(_Home)
