@@ -44,7 +44,7 @@ Public Class CardTests
     Public Sub ReadCardShowsTemplatePagesWithReadOnlyFieldsAndMasksProtectedOnes()
         Dim keyCard As KeyCard = CardFiles.LogOn(_Home)
         Dim path As String = CardFiles.SaveCard(_Home, keyCard, "Title", "Bank", "Password", "pw1", "PIN", "1234")
-        CardFiles.OnShown(Of CardEditor)(Sub(f) f.DialogResult = DialogResult.OK)
+        Desktop.OnShown(Of CardEditor)(Sub(f) f.DialogResult = DialogResult.OK)
         Using editor As New CardEditor
             editor.ExecuteDialog(Nothing, CardEditor.CardEditorMode.Reading, Card.Open(path, keyCard), path)
 
@@ -73,7 +73,7 @@ Public Class CardTests
     Public Sub CardGivenAtStartIsReadAndAnEditThereIsSavedToItsFile()
         Dim keyCard As KeyCard = CardFiles.LogOn(_Home)
         Dim path As String = CardFiles.SaveCard(_Home, keyCard, "Title", "Bank")
-        CardFiles.OnShown(Of CardEditor)(Sub(f)
+        Desktop.OnShown(Of CardEditor)(Sub(f)
                                              f.GetType().GetMethod("SwitchToEdit", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, Nothing)
                                              FieldControl(f, "UserName").Text = "bob"
                                              f.DialogResult = DialogResult.OK
@@ -91,7 +91,7 @@ Public Class CardTests
     Public Sub EditCardSavesToTheSameFileAndTheLockButtonEncryptsIt()
         Dim keyCard As KeyCard = CardFiles.LogOn(_Home)
         Dim path As String = CardFiles.SaveCard(_Home, Nothing, "Title", "Bank")
-        CardFiles.OnShown(Of CardEditor)(Sub(f)
+        Desktop.OnShown(Of CardEditor)(Sub(f)
                                              FieldControl(f, "UserName").Text = "bob"
                                              Desktop.Part(Of CommonDialogButton)(f, "_EncryptedButton").Pushed = True
                                              f.DialogResult = DialogResult.OK
@@ -112,12 +112,12 @@ Public Class CardTests
     Public Sub DynamicFieldIsSavedWithTheCardAndShownOnItsPage()
         Dim keyCard As KeyCard = CardFiles.LogOn(_Home)
         Dim path As String = CardFiles.SaveCard(_Home, keyCard, "Title", "Bank")
-        CardFiles.OnShown(Of FieldCardEditor)(Sub(f)
+        Desktop.OnShown(Of FieldCardEditor)(Sub(f)
                                                   f.AddFieldButton_Click()
                                                   Lines(f).First(Function(l) Not l.CardField.IsStatic).InnerControl.Text = "4711"
                                                   f.DialogResult = DialogResult.OK
                                               End Sub)
-        CardFiles.OnShown(Of DynamicFieldEditor)(Sub(f)
+        Desktop.OnShown(Of DynamicFieldEditor)(Sub(f)
                                                      Desktop.Part(Of TextBox)(f, "CaptionText").Text = "Locker"
                                                      Desktop.Part(Of ComboBox)(f, "PageCombo").SelectedValue = "Notes"
                                                      f.DialogResult = DialogResult.OK
@@ -126,7 +126,7 @@ Public Class CardTests
             Assert.That(editor.ExecuteDialog(Nothing, CardEditor.CardEditorMode.Editing, Card.Open(path, keyCard), path))
         End Using
 
-        CardFiles.OnShown(Of CardEditor)(Sub(f) f.DialogResult = DialogResult.OK)
+        Desktop.OnShown(Of CardEditor)(Sub(f) f.DialogResult = DialogResult.OK)
         Using editor As New CardEditor
             editor.ExecuteDialog(Nothing, CardEditor.CardEditorMode.Reading, Card.Open(path, keyCard), path)
 
@@ -167,7 +167,7 @@ Public Class CardTests
     ''' The next editor fills in a new Account card, with its lock button released if not encrypted.
     ''' </summary>
     Protected Function CreateCard(ByVal title As String, ByVal encrypted As Boolean) As String
-        CardFiles.OnShown(Of CardEditor)(Sub(f)
+        Desktop.OnShown(Of CardEditor)(Sub(f)
                                              FieldControl(f, "Title").Text = title
                                              FieldControl(f, "UserName").Text = "ann"
                                              ' A new card comes encrypted; the user may release the lock.

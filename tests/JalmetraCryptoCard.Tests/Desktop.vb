@@ -11,6 +11,7 @@ Public Class Desktop
     Protected Shared _Answers As New Queue(Of DialogResult)
     Protected Shared _Steps As New Queue(Of KeyValuePair(Of Type, Action(Of Form)))
     Protected Shared _Handled As New List(Of Form)
+    Protected Shared _Driven As New List(Of Form)
 
     ''' <summary>
     ''' The texts of the message boxes shown since NewProfile, in order.
@@ -29,6 +30,7 @@ Public Class Desktop
         _Answers.Clear()
         _Steps.Clear()
         _Handled.Clear()
+        _Driven.Clear()
         If _Timer Is Nothing Then
             _Timer = New Timer
             _Timer.Interval = 50
@@ -91,19 +93,41 @@ Public Class Desktop
         Loop
     End Sub
 
+    ''' <summary>
+    ''' While a message box is open, a dialog's accept handler may still be running under it, so
+    ''' steps wait for the next tick without one. A dialog whose step is still running (it opened
+    ''' another dialog) takes no other step until that one is done.
+    ''' </summary>
     Protected Shared Sub TickHandler(ByVal sender As Object, ByVal e As EventArgs)
-        For Each form As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
-            If _Handled.Contains(form) OrElse Not form.Visible Then Continue For
-            If form.GetType().Name = "MessageBoxForm" Then
-                _Handled.Add(form)
-                Messages.Add(CStr(form.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form)))
-                form.DialogResult = If(_Answers.Count > 0, _Answers.Dequeue(), DialogResult.OK)
-            ElseIf _Steps.Count > 0 AndAlso _Steps.Peek().Key.IsInstanceOfType(form) Then
-                ' Run outside this tick, so the message boxes the step leads to are answered too.
-                ' A dialog that stays open, after a refused accept, takes the next step as well.
-                form.BeginInvoke(_Steps.Dequeue().Value, form)
-            End If
+        Dim forms As List(Of Form) = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible).ToList()
+        Dim boxes As List(Of Form) = forms.Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+        For Each box As Form In boxes.Except(_Handled).ToList()
+            _Handled.Add(box)
+            Messages.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(box)))
+            box.DialogResult = If(_Answers.Count > 0, _Answers.Dequeue(), DialogResult.OK)
         Next
+        If boxes.Count > 0 OrElse _Steps.Count = 0 Then Return
+
+        Dim dialog As Form = forms.FirstOrDefault(Function(f) _Steps.Peek().Key.IsInstanceOfType(f) AndAlso Not _Driven.Contains(f))
+        If dialog Is Nothing Then Return
+        ' Run outside this tick, so the message boxes the step leads to are answered too. A
+        ' dialog that stays open, after a refused accept, takes the next step as well.
+        dialog.BeginInvoke(New Action(Of Form, Action(Of Form))(AddressOf RunStep), dialog, _Steps.Dequeue().Value)
+    End Sub
+
+    ''' <summary>
+    ''' A step that fails closes its dialog, so the test fails instead of waiting for ever.
+    ''' </summary>
+    Protected Shared Sub RunStep(ByVal dialog As Form, ByVal action As Action(Of Form))
+        _Driven.Add(dialog)
+        Try
+            action(dialog)
+        Catch ex As Exception
+            TestContext.Progress.WriteLine(ex.ToString())
+            dialog.DialogResult = DialogResult.Cancel
+        Finally
+            _Driven.Remove(dialog)
+        End Try
     End Sub
 
 End Class

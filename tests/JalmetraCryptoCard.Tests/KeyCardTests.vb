@@ -16,7 +16,7 @@ Public Class KeyCardTests
     Public Sub LogOnRefusesAWrongPasswordThenLogsOnAndStoresThePickedKeyCard()
         Dim path As String = CardFiles.NewKeyCard(_Home, "secret").Path
         CardFiles.OnLogOn(path, "wrong")
-        CardFiles.OnShown(CardFiles.Later(Of AuthenticationDialog)(Sub(f) f.DialogResult = DialogResult.Cancel))
+        Desktop.OnShown(Of AuthenticationDialog)(Sub(f) f.DialogResult = DialogResult.Cancel)
         Using dialog As New AuthenticationDialog
             Assert.That(dialog.ExecuteDialog(Nothing), [Is].False)
         End Using
@@ -39,14 +39,14 @@ Public Class KeyCardTests
     <Test>
     Public Sub CreateKeyCardSavesItInTheChosenFolderAndLogsOn()
         Dim folder As String = Directory.CreateDirectory(System.IO.Path.Combine(_Home, "Keys")).FullName
-        CardFiles.OnShown(Of CreateKeyCardDialog)(Sub(f)
+        Desktop.OnShown(Of CreateKeyCardDialog)(Sub(f)
                                                       Desktop.Part(Of Button)(f, "KeyCardFolderButton").PerformClick()
                                                       Desktop.Part(Of TextBox)(f, "KeyCardFileNameText").Text = "Mine"
                                                       Desktop.Part(Of TextBox)(f, "PasswordText").Text = "secret"
                                                       Desktop.Part(Of TextBox)(f, "ConfirmPasswordText").Text = "secret"
                                                       f.DialogResult = DialogResult.OK
                                                   End Sub)
-        CardFiles.OnShown(Of FolderBrowserDialog)(Sub(f)
+        Desktop.OnShown(Of FolderBrowserDialog)(Sub(f)
                                                       CardFiles.Browse(f, folder)
                                                       f.DialogResult = DialogResult.OK
                                                   End Sub)
@@ -66,18 +66,17 @@ Public Class KeyCardTests
     Public Sub CreateKeyCardRefusesEmptyNameEmptyPasswordMismatchAndAnExistingFile()
         Dim existing() As Byte = File.ReadAllBytes(CardFiles.NewKeyCard(_Home, "first").Path)
         Dim fill As Func(Of String, String, String, Action(Of CreateKeyCardDialog)) =
-            Function(name, password, confirm) CardFiles.Later(Of CreateKeyCardDialog)(
-                Sub(f)
+            Function(name, password, confirm) Sub(f)
                     Desktop.Part(Of TextBox)(f, "KeyCardFileNameText").Text = name
                     Desktop.Part(Of TextBox)(f, "PasswordText").Text = password
                     Desktop.Part(Of TextBox)(f, "ConfirmPasswordText").Text = confirm
                     f.DialogResult = DialogResult.OK
-                End Sub)
-        CardFiles.OnShown(fill("", "secret", "secret"))
-        CardFiles.OnShown(fill("Mine", "", ""))
-        CardFiles.OnShown(fill("Mine", "secret", "secreT"))
-        CardFiles.OnShown(fill("KeyCard", "secret", "secret"))
-        CardFiles.OnShown(CardFiles.Later(Of CreateKeyCardDialog)(Sub(f) f.DialogResult = DialogResult.Cancel))
+                End Sub
+        Desktop.OnShown(fill("", "secret", "secret"))
+        Desktop.OnShown(fill("Mine", "", ""))
+        Desktop.OnShown(fill("Mine", "secret", "secreT"))
+        Desktop.OnShown(fill("KeyCard", "secret", "secret"))
+        Desktop.OnShown(Of CreateKeyCardDialog)(Sub(f) f.DialogResult = DialogResult.Cancel)
         Using dialog As New CreateKeyCardDialog
             Assert.That(dialog.ExecuteDialog(Nothing), [Is].False)
         End Using
@@ -96,12 +95,12 @@ Public Class KeyCardTests
                                    Desktop.Part(Of TextBox)(f, "PasswordText").Text = password
                                    f.DialogResult = DialogResult.OK
                                End Sub
-        CardFiles.OnShown(Of UpgradeKeyCardDialog)(Sub(f)
+        Desktop.OnShown(Of UpgradeKeyCardDialog)(Sub(f)
                                                        Desktop.Part(Of Button)(f, "KeyCardPathButton").PerformClick()
                                                        enter("wrong")(f)
                                                    End Sub)
-        CardFiles.OnShown(Of OpenFileDialog)(Sub(f) CardFiles.PickFile(f, path))
-        CardFiles.OnShown(CardFiles.Later(enter("secret")))
+        Desktop.OnShown(Of OpenFileDialog)(Sub(f) CardFiles.PickFile(f, path))
+        Desktop.OnShown(enter("secret"))
         Using dialog As New UpgradeKeyCardDialog
             Assert.That(dialog.ExecuteDialog(Nothing))
         End Using
@@ -121,7 +120,7 @@ Public Class KeyCardTests
         Dim keyCard As KeyCard = CardFiles.LogOn(_Home)
         Dim cardPath As String = CardFiles.SaveCard(_Home, keyCard, "Title", "Bank")
         Authentication.LogOff()
-        CardFiles.OnShown(Of ChangePasswordDialog)(Sub(f)
+        Desktop.OnShown(Of ChangePasswordDialog)(Sub(f)
                                                        Desktop.Part(Of TextBox)(f, "OldPasswordText").Text = "secret"
                                                        Desktop.Part(Of TextBox)(f, "NewPasswordText").Text = "new"
                                                        Desktop.Part(Of TextBox)(f, "ConfirmPasswordText").Text = "new"
@@ -316,12 +315,12 @@ Friend Class CardFiles
     ''' The next AuthenticationDialog picks the key card with its browse button and enters the password.
     ''' </summary>
     Public Shared Sub OnLogOn(ByVal path As String, ByVal password As String)
-        CardFiles.OnShown(Of AuthenticationDialog)(Sub(f)
+        Desktop.OnShown(Of AuthenticationDialog)(Sub(f)
                                                        Desktop.Part(Of Button)(f, "KeyCardButton").PerformClick()
                                                        Desktop.Part(Of TextBox)(f, "PasswordText").Text = password
                                                        f.DialogResult = DialogResult.OK
                                                    End Sub)
-        CardFiles.OnShown(Of OpenFileDialog)(Sub(f) PickFile(f, path))
+        Desktop.OnShown(Of OpenFileDialog)(Sub(f) PickFile(f, path))
     End Sub
 
     ''' <summary>
@@ -336,38 +335,6 @@ Friend Class CardFiles
         Next
         tree.SelectedNode = node
     End Sub
-
-    ''' <summary>
-    ''' Desktop.OnShown, with a step that fails closing its dialog with Cancel, so that the test
-    ''' fails rather than waits for ever.
-    ''' </summary>
-    Public Shared Sub OnShown(Of T As Form)(ByVal action As Action(Of T))
-        Desktop.OnShown(Of T)(Sub(f)
-                                  Try
-                                      action(f)
-                                  Catch ex As Exception
-                                      TestContext.Progress.WriteLine(ex.ToString())
-                                      f.DialogResult = DialogResult.Cancel
-                                  End Try
-                              End Sub)
-    End Sub
-
-    ''' <summary>
-    ''' A step for a dialog that stays open after a refused accept. Desktop hands it over while the
-    ''' message box of the refusal still runs inside the accept handler, where a new DialogResult is
-    ''' lost; so it waits for a timer tick outside that message box.
-    ''' </summary>
-    Public Shared Function Later(Of T As Form)(ByVal action As Action(Of T)) As Action(Of T)
-        Return Sub(f)
-                   Dim timer As New Timer With {.Interval = 20}
-                   AddHandler timer.Tick, Sub()
-                                              If New Diagnostics.StackTrace().GetFrames().Any(Function(frame) frame.GetMethod().DeclaringType Is GetType(MessageBox)) Then Return
-                                              timer.Dispose()
-                                              action(f)
-                                          End Sub
-                   timer.Start()
-               End Sub
-    End Function
 
     Public Shared Sub PickFile(ByVal dialog As OpenFileDialog, ByVal path As String)
         Browse(dialog, System.IO.Path.GetDirectoryName(path))
