@@ -80,7 +80,7 @@ Public Class Application
 
     Shared ReadOnly Property ApplicationFolder() As String
         Get
-            ' CodeBase names the assembly file itself; GetDirectoryName strips the file name
+            ' Location names the assembly file itself; GetDirectoryName strips the file name
             ' and leaves its folder.
             Return System.IO.Path.GetDirectoryName( _
                            System.Reflection.Assembly.GetExecutingAssembly.Location)

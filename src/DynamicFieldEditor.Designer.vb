@@ -56,6 +56,7 @@ Partial Class DynamicFieldEditor
         '
         'PageCombo
         '
+        Me.PageCombo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.PageCombo.Location = New System.Drawing.Point(4, 48)
         Me.PageCombo.Size = New System.Drawing.Size(232, 21)
         '

@@ -87,6 +87,15 @@ Public Class DynamicFieldEditor
         End If
     End Sub
 
+    Protected Sub PageCombo_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles PageCombo.SelectedIndexChanged
+        ' A dynamic field always sits on a page of the template. When the combo loses its
+        ' selection, the first page (where a new field starts) is selected, so DialogAccepted
+        ' never writes Nothing as the field's page.
+        If Me.PageCombo.SelectedIndex = -1 AndAlso Me.PageCombo.Items.Count > 0 Then
+            Me.PageCombo.SelectedIndex = 0
+        End If
+    End Sub
+
     Protected Sub MultilineCheck_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MultilineCheck.Click
         ' Checking Multiline switches the type back to Text (index 0), keeping the two choices
         ' consistent.

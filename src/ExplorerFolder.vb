@@ -41,7 +41,13 @@ Public Class ExplorerFolder
     ' Methods
     Public Overrides Sub Relink(ByVal parentFolder As System.IO.DirectoryInfo)
         ' The new path is the new parent plus the same name. Parent \Cards\Work and name Bank give
-        ' \Cards\Work\Bank. Text and children are untouched.
+        ' \Cards\Work\Bank. Text is untouched; the children of a populated folder are relinked
+        ' under the new path in turn, down to the deepest folder read.
         _InnerFolder = New System.IO.DirectoryInfo(System.IO.Path.Combine(parentFolder.FullName, _InnerFolder.Name))
+        If _Populated Then
+            For Each child As ExplorerFileSystemNode In Nodes
+                child.Relink(_InnerFolder)
+            Next
+        End If
     End Sub
 End Class

@@ -222,10 +222,11 @@ Public Class Settings
     End Sub
 
     ''' <summary>
-    ''' DWORDs come back from the registry as UInt32.
+    ''' DWORDs come back from the registry as UInt32; the same 32 bits give back the Integer that
+    ''' Save wrote, so a stored -1 reads back as -1.
     ''' </summary>
     Protected Shared Function ReadNumber(ByVal key As Registry.RegistryKey, ByVal name As String, ByVal defaultValue As Integer) As Integer
-        Return CInt(key.GetValue(name, CUInt(defaultValue)))
+        Return BitConverter.ToInt32(BitConverter.GetBytes(CUInt(key.GetValue(name, CUInt(defaultValue)))), 0)
     End Function
 
     Protected Shared Function ReadFlag(ByVal key As Registry.RegistryKey, ByVal name As String, ByVal defaultValue As Boolean) As Boolean

@@ -138,6 +138,29 @@ Public Class CardTests
     End Sub
 
     <Test>
+    Public Sub DynamicFieldWhosePageIsClearedGoesOnTheFirstPage()
+        Dim keyCard As KeyCard = CardFiles.LogOn(_Home)
+        Dim path As String = CardFiles.SaveCard(_Home, keyCard, "Title", "Bank")
+        Desktop.OnShown(Of FieldCardEditor)(Sub(f)
+                                                  f.AddFieldButton_Click()
+                                                  f.DialogResult = DialogResult.OK
+                                              End Sub)
+        Desktop.OnShown(Of DynamicFieldEditor)(Sub(f)
+                                                     Desktop.Part(Of ComboBox)(f, "PageCombo").SelectedIndex = -1
+                                                     f.DialogResult = DialogResult.OK
+                                                 End Sub)
+        Using leftovers As New ExplorerTests.Leftovers(GetType(CardEditor))
+            Using editor As New FieldCardEditor
+                Assert.That(editor.ExecuteDialog(Nothing, CardEditor.CardEditorMode.Editing, Card.Open(path, keyCard), path))
+            End Using
+        End Using
+
+        Assert.That(Desktop.Messages, [Is].Empty)
+        Dim field As DynamicField = Card.Open(path, keyCard).Fields.OfType(Of DynamicField)().Single()
+        Assert.That(field.Page, [Is].EqualTo(CardFiles.Account.Pages(0).Name))
+    End Sub
+
+    <Test>
     Public Sub Version1CardTakesImportExpressionsAndBadTemplatesAreReported()
         Dim path As String = System.IO.Path.Combine(_Home, "Old.ccd")
         CardFiles.WriteVersion1Card(path, Nothing, "Name", "Bank", "User", "ann", "Comment", "old")

@@ -273,6 +273,20 @@ Public Class ExplorerTests
             End Using
         End Sub
 
+        <Test>
+        Public Sub RenameRepointsTheFoldersReadTwoLevelsBelow()
+            Dim home As String = NewHome()
+            Directory.CreateDirectory(System.IO.Path.Combine(home, "A1", "B1", "C1"))
+
+            Using window As New Window
+                Dim deepest As TreeNode = window.Choose("A1", "B1", "C1")
+                Fill(Of RenameDialog)("NameText", "A2")
+                window.Choose("A1")
+                window.Click("FolderRenameMenu")
+                Assert.That(PathOf(deepest), [Is].EqualTo(System.IO.Path.Combine(home, "A2", "B1", "C1")))
+            End Using
+        End Sub
+
     End Class
 
     <TestFixture, Apartment(Threading.ApartmentState.STA)>

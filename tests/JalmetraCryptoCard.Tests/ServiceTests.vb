@@ -272,6 +272,14 @@ Public Class ServiceTests
             Assert.That(Settings.CurrentSettings.LabelLocation, [Is].EqualTo(Settings.LabelLocationEnum.Beside))
         End Sub
 
+        <Test>
+        Public Sub ANegativeNumberComesBackAfterLoad()
+            Settings.CurrentSettings.LogOffTimeOut = -1
+            Settings.Save()
+            Settings.Load()
+            Assert.That(Settings.CurrentSettings.LogOffTimeOut, [Is].EqualTo(-1))
+        End Sub
+
     End Class
 
     ''' <summary>
