@@ -245,6 +245,9 @@ Public Partial Class CardEditor
         Me._Tab.BackColor = ApplicationStyleSheet.CardBackColor
         ' Page.Build draws through a handle of its own, which must sit under the tab's handle.
         Me._Tab.CreateControl()
+        ' Page.Build sizes the values from the page's width, so the tab and each page have their
+        ' size before it runs: Mono leaves a value built 0 wide unmapped.
+        Me._Tab.Size = New Size(Me.ClientSize.Width, Me.ClientSize.Height - HEADER_HEIGHT)
 
         ' Set up the pages.
         Dim page As Page
@@ -260,6 +263,7 @@ Public Partial Class CardEditor
             ' Layout is held off while the page is added to the tab, then re-enabled before Build
             ' lays out its fields.
             page.SuspendLayout = True
+            page.Size = New Size(Me._Tab.ClientSize.Width, Me._Tab.TabPageHeight)
             Me._Tab.Controls.Add(page)
             page.SuspendLayout = False
             page.Build()
@@ -458,7 +462,9 @@ Public Partial Class CardEditor
         ' be saved.  Therefore, we need to close the card to avoid
         ' issues with checking the key validity.
         If Not Authentication.Authenticated And Me._Card.Encrypted Then
-            ' Closing runs OnClosing, which suspends further layout.
+            ' The editor closes as a cancel, so nothing is saved. Closing runs OnClosing, which
+            ' suspends further layout.
+            Me.DialogResult = DialogResult.Cancel
             Me.Close()
         End If
     End Sub

@@ -16,6 +16,24 @@ Public Class CardTests
         End Sub
     End Class
 
+    ''' <summary>
+    ''' A card editor that notes the widths of its first page's values as the built tab is added:
+    ''' Mono leaves a value that was built 0 wide unmapped.
+    ''' </summary>
+    Protected Class BuiltCardEditor
+        Inherits CardEditor
+
+        Public BuiltWidths() As Integer
+
+        Protected Overrides Sub OnControlAdded(ByVal e As ControlEventArgs)
+            MyBase.OnControlAdded(e)
+            If TypeOf e.Control Is TabControl Then
+                Dim page As Page = e.Control.Controls.OfType(Of Page)().First()
+                BuiltWidths = Desktop.Part(Of PageLineCollection)(page, "_PageLineCollection").Cast(Of PageLine)().Select(Function(l) l.InnerControl.Width).ToArray()
+            End If
+        End Sub
+    End Class
+
     Protected _Home As String
 
     <SetUp>
@@ -56,6 +74,19 @@ Public Class CardTests
             Assert.That(password.Protected And Desktop.Part(Of Boolean)(password, "_Hidden"))
             Assert.That(CType(FieldControl(editor, "Title"), ReadOnlyControls.TextControl).Protected, [Is].False)
         End Using
+    End Sub
+
+    <Test>
+    Public Sub CardReadTwiceInARowBuildsEveryValueOfItsFirstPageWide()
+        Dim keyCard As KeyCard = CardFiles.LogOn(_Home)
+        Dim path As String = CardFiles.SaveCard(_Home, keyCard, "Title", "Bank", "UserName", "ann")
+        For Each time As Integer In {1, 2}
+            Desktop.OnShown(Of BuiltCardEditor)(Sub(f) f.DialogResult = DialogResult.OK)
+            Using editor As New BuiltCardEditor
+                editor.ExecuteDialog(Nothing, CardEditor.CardEditorMode.Reading, Card.Open(path, keyCard), path)
+                Assert.That(editor.BuiltWidths, [Is].Not.Empty.And.All.GreaterThan(0))
+            End Using
+        Next
     End Sub
 
     ''' <summary>

@@ -207,6 +207,27 @@ Public Class ExplorerTests
         End Sub
 
         <Test>
+        Public Sub LogOffClosesACardBeingEditedWithoutSavingIt()
+            NewCard(Settings.CurrentSettings.HomeFolder, "Visa", "PIN 4711")
+            Dim path As String = System.IO.Path.Combine(Settings.CurrentSettings.HomeFolder, "Visa.ccd")
+            Dim saved() As Byte = File.ReadAllBytes(path)
+            Using window As New Window
+                Desktop.OnShown(Of CardEditor)(Sub(editor)
+                                                     Desktop.Part(Of Page)(Desktop.Part(Of TabControl)(editor, "_Tab"), "CurrentPage").FirstField.Text = "changed"
+                                                     window.Press("AuthenticateButton")
+                                                 End Sub)
+                Using leftovers As New Leftovers(GetType(CardEditor), GetType(AuthenticationDialog))
+                    window.Choose("Visa")
+                    window.Click("CardEditMenu")
+                    Assert.That(leftovers.Found, [Is].Empty)
+                End Using
+            End Using
+
+            Assert.That(Desktop.Messages, [Is].Empty)
+            Assert.That(File.ReadAllBytes(path), [Is].EqualTo(saved))
+        End Sub
+
+        <Test>
         Public Sub InactivityTimeOutLogsOff()
             Settings.CurrentSettings.LogOffTimeOut = 5
             Using window As New Window
