@@ -8,6 +8,7 @@ missing=()
 command -v mono >/dev/null 2>&1 || missing+=(mono-complete)
 command -v Xvfb >/dev/null 2>&1 || missing+=(xvfb xauth)
 command -v gcc >/dev/null 2>&1 || missing+=(gcc)
+command -v xclip >/dev/null 2>&1 || missing+=(xclip)
 if [ ${#missing[@]} -gt 0 ]; then
   export DEBIAN_FRONTEND=noninteractive
   apt-get update -qq

@@ -11,7 +11,9 @@ Public Class SystemClipboard
         If text = "" Then
             System.Windows.Forms.Clipboard.Clear()
         Else
-            System.Windows.Forms.Clipboard.SetText(text)
+            ' A plain string: Clipboard.SetText's data object makes Mono mark its String format
+            ' serializable, and Mono then deserializes another program's text under that format.
+            System.Windows.Forms.Clipboard.SetDataObject(text, True)
         End If
     End Sub
 

@@ -474,7 +474,7 @@ Public Class ExplorerTests
         Public Sub FileExitSavesTheSettingsEmptiesTheClipboardAndDisposesTheWindow()
             Dim home As String = NewHome()
             Dim window As New Window
-            System.Windows.Forms.Clipboard.SetText("PIN 4711")
+            System.Windows.Forms.Clipboard.SetDataObject("PIN 4711", True)
             window.Click("FileExitMenu")
 
             Assert.That(window.IsDisposed)

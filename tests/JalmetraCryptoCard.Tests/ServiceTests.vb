@@ -210,7 +210,7 @@ Public Class ServiceTests
                                                         Use(title, PASTE)
                                                         Use(title, PASTE)
                                                         title.Select(4, 0)
-                                                        System.Windows.Forms.Clipboard.SetText(" & ")
+                                                        System.Windows.Forms.Clipboard.SetDataObject(" & ", True)
                                                         Use(title, PASTE)
                                                         seen.Add(title.Text)
                                                         Use(title, SELECT_ALL)
@@ -223,6 +223,39 @@ Public Class ServiceTests
             End Using
 
             Assert.That(seen, [Is].EqualTo({home, "Bank|", "Bank & Bank", ""}))
+        End Sub
+
+        <Test>
+        Public Sub PasteTakesAnotherProgramsTextAfterTheProgramsOwnCopy()
+            ExplorerTests.NewHome()
+            Dim pasted As String = Nothing
+            Desktop.OnShown(Of CreateKeyCardDialog)(Sub(f)
+                                                        Dim title As TextBox = Desktop.Part(Of TextBox)(f, "KeyCardTitleText")
+                                                        title.Text = "Bank"
+                                                        Use(title, SELECT_ALL)
+                                                        Use(title, COPY)
+                                                        Desktop.Wait(100)
+                                                        ' Then another program (xclip, kept in the foreground) takes the clipboard.
+                                                        Using xclip As New Diagnostics.Process
+                                                            xclip.StartInfo = New Diagnostics.ProcessStartInfo("xclip", "-i -quiet -selection clipboard") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardError = True}
+                                                            xclip.Start()
+                                                            Try
+                                                                xclip.StandardInput.Write("other")
+                                                                xclip.StandardInput.Close()
+                                                                xclip.StandardError.ReadLine()
+                                                                Use(title, PASTE)
+                                                            Finally
+                                                                If Not xclip.HasExited Then xclip.Kill()
+                                                            End Try
+                                                        End Using
+                                                        pasted = title.Text
+                                                        f.DialogResult = DialogResult.Cancel
+                                                    End Sub)
+            Using dialog As New CreateKeyCardDialog
+                dialog.ExecuteDialog()
+            End Using
+
+            Assert.That(pasted, [Is].EqualTo("other"))
         End Sub
 
     End Class
