@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# Installs what the build and the program need (Mono, Xvfb, gcc), then builds the program, its
+# Installs what the build and the program need (Mono, Xvfb, gcc; xclip, another program on the clipboard in the tests), then builds the program, its
 # stand-ins in stubs/ and the tests. Used by test.sh and start.sh.
 set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
