@@ -1,6 +1,7 @@
 #!/usr/bin/env bash
-# Installs what the build and the program need (Mono, Xvfb, gcc; xclip, another program on the clipboard in the tests), then builds the program, its
-# stand-ins in stubs/ and the tests. Used by test.sh and start.sh.
+# Installs what the build and the program need (Mono, Xvfb, gcc; xclip, the other program on the
+# clipboard in the tests), then builds the program, its stand-ins in stubs/ and the tests. Used by
+# test.sh and start.sh.
 set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
 
