@@ -967,15 +967,9 @@ Public Class Explorer
     ' Rename the node.
     explorerFolder.Text = dialog.Name
 
-    ' Call relink on each child node if the folder is populated.
-    If explorerFolder.Populated Then
-      ' Child nodes still hold paths under the old folder name; Relink gives each one the
-      ' renamed folder. Unpopulated folders have no child nodes to fix.
-      Dim explorerFileSystemNode As ExplorerFileSystemNode
-      For Each explorerFileSystemNode In explorerFolder.Nodes
-        explorerFileSystemNode.Relink(explorerFolder.InnerFolder)
-      Next
-    End If
+    ' Child nodes still hold paths under the old folder name; relinking the renamed folder in
+    ' place relinks each child of a populated folder, down to the deepest folder read.
+    explorerFolder.Relink(explorerFolder.InnerFolder.Parent)
 
   End Sub
 
