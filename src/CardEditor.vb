@@ -298,8 +298,8 @@ Public Partial Class CardEditor
             End If
         Next
         ' Set focus to the first item on the top page so that 
-        ' the user can begin editing immediately.
-        If Me._Tab.CurrentPage IsNot Nothing Then
+        ' the user can begin editing immediately. A page with no fields leaves nothing to focus.
+        If Me._Tab.CurrentPage IsNot Nothing AndAlso CType(Me._Tab.CurrentPage, Page).FirstField IsNot Nothing Then
             CType(Me._Tab.CurrentPage, Page).FirstField.Focus()
         End If
 

@@ -91,6 +91,8 @@ Public Class CommonDialog
             ' Brushes are recreated when the header is turned on and released when it is turned
             ' off.
             If Me._DrawHeader Then
+                Me._HeaderBackBrush.Dispose()
+                Me._HeaderForeBrush.Dispose()
                 Me._HeaderBackBrush = New SolidBrush(Me._HeaderBackColor)
                 Me._HeaderForeBrush = New SolidBrush(Me._HeaderForeColor)
             Else

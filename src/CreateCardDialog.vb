@@ -91,6 +91,7 @@ Public Class CreateCardDialog
 			Dim Item As New TemplateItem(Template, ListViewIcons.Images.Count - 1)
 			ListView.Items.Add(Item)
 		Next
+		If ListView.SmallImageList IsNot Nothing Then ListView.SmallImageList.Dispose()
 		ListView.SmallImageList = ListViewIcons
 		ListView.EndUpdate()
 	End Sub

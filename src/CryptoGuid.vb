@@ -33,6 +33,7 @@ Public Class CryptoGuid
 
             Return New CryptoGuid(buffer)
         Catch
+            Throw
         Finally
             If Not hProv.Equals(IntPtr.Zero) Then WinAPI.CryptReleaseContext(hProv, 0)
         End Try

@@ -29,6 +29,7 @@ Public Class CryptoService
             CreateCryptoKey()
         Catch
             Dispose()
+            Throw
         End Try
     End Sub
 

@@ -839,10 +839,12 @@ Public Class Explorer
     ' Create the home explorer node.
     Dim Root As New ExplorerRoot(homeFolder)
 
-    ' Clear removes every top-level node, the search results node included.
+    ' Clear removes every top-level node, the search results node included, so the next search
+    ' makes a new one.
     Tree.BeginUpdate()
     ' Clear the tree
     Tree.Nodes.Clear()
+    _CurrentSearchNode = Nothing
 
     ' Add the Root node.
     Tree.Nodes.Add(Root)
@@ -890,13 +892,14 @@ Public Class Explorer
     ' Get the directories from the folder.
     Dim folders() As DirectoryInfo
     Dim files() As FileInfo
-    ' Populated is already set before this read, so a folder whose listing throws is marked done
-    ' and is not read again. It keeps whatever child nodes it had.
+    ' A folder whose listing throws keeps whatever child nodes it had and is read again at the
+    ' next expand.
     Try
       folders = explorerFolder.InnerFolder.GetDirectories()
       ' Only *.ccd files are listed as cards; other files in the folder are ignored.
       files = explorerFolder.InnerFolder.GetFiles("*.ccd")
     Catch ex As Exception
+      explorerFolder.Populated = False
       Return
     End Try
 
@@ -970,6 +973,8 @@ Public Class Explorer
     ' Child nodes still hold paths under the old folder name; relinking the renamed folder in
     ' place relinks each child of a populated folder, down to the deepest folder read.
     explorerFolder.Relink(explorerFolder.InnerFolder.Parent)
+    ' The root is the home folder, so the setting follows its new name.
+    If TypeOf explorerFolder Is ExplorerRoot Then Settings.CurrentSettings.HomeFolder = explorerFolder.InnerFolder.FullName
 
   End Sub
 
@@ -1135,9 +1140,10 @@ Public Class Explorer
     If TypeOf operation.InnerObject Is ExplorerFile Then
       Select Case operation.Type
         Case Clipboard.ClipboardOperation.ClipboardOperationType.Cut
-          ' Perform the move.
-          MoveExplorerFile(CType(operation.InnerObject, ExplorerFile), explorerFolder)
-          Clipboard.CommitOperation()
+          ' Perform the move. As for a folder, the cut is committed only when the move succeeds.
+          If MoveExplorerFile(CType(operation.InnerObject, ExplorerFile), explorerFolder) Then
+            Clipboard.CommitOperation()
+          End If
         Case Clipboard.ClipboardOperation.ClipboardOperationType.Copy
           ' Perform the copy.
           CopyExplorerFile(CType(operation.InnerObject, ExplorerFile), explorerFolder)
@@ -1522,9 +1528,9 @@ Public Class Explorer
     ' Check to see if the type of the selected node is a card.
     If TypeOf Tree.SelectedNode Is ExplorerFile Then
       ' Format the menus.
-      FileNewCardMenu.Enabled = True
-      ' New Card stays on for a card, because ShowCreateCardDialog then uses the card's parent
-      ' folder.
+      ' New Card stays on for a card in a folder, because ShowCreateCardDialog then uses the
+      ' card's parent folder; a card among the search results has no folder node to add to.
+      FileNewCardMenu.Enabled = TypeOf Tree.SelectedNode.Parent Is ExplorerFolder
       FileNewFolderMenu.Enabled = False
 
       EditCutMenu.Enabled = True
@@ -1534,7 +1540,7 @@ Public Class Explorer
       EditFindMenu.Enabled = False
 
       ' Format the toolbar.
-      NewCardButton.Enabled = True
+      NewCardButton.Enabled = FileNewCardMenu.Enabled
       FindButton.Enabled = False
 
       ' Set the context menu.

@@ -272,7 +272,7 @@ Public Class KeyCard
 
         stw.Write(_Key)
         stw.Write(_Created)
-        stw.Write(_Title)
+        stw.Write(If(_Title, String.Empty))
 
     End Sub
 

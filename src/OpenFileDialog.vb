@@ -206,7 +206,7 @@ Public Class OpenFileDialog
         ' This list is built here, not in the constructor, so a FileIcon assigned after
         ' construction is still used.
         Dim flView As New ImageList()
-        flView.Images.Add(_FileIcon)
+        If _FileIcon IsNot Nothing Then flView.Images.Add(_FileIcon)
         Me.View.SmallImageList = flView
 
         Dim nodeRoot As New RootNode(New DirectoryInfo("\"))

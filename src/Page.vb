@@ -101,8 +101,13 @@ Public Class Page
     ' ----------------------------------------------------------------
     Public Sub Build()
         _PageLineCollection.Clear()
+        ' The old labels and fields are disposed, which also takes them off the page.
+        Do While Controls.Count > 0
+            Controls(0).Dispose()
+        Loop
         Controls.Clear()
         _FirstField = Nothing
+        _LabelWidth = 0
 
         Dim staticField As TemplateField
         Dim currentLine As PageLine

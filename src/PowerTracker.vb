@@ -104,7 +104,7 @@ Public Class PowerTracker
 
 		Public ReadOnly Property SystemPowerState() As Byte()
 			Get
-				Dim b(Length) As Byte
+				Dim b(Length - 1) As Byte
 				Buffer.BlockCopy(m_data, 12, b, 0, Length)
 				SystemPowerState = b
 			End Get
@@ -167,10 +167,12 @@ Public Class PowerTracker
 		Dim opts As New MSGQUEUEOPTIONS()
 		opts.bReadAccess = 1
 		MsgQueueWait = CreateMsgQueue("PowerEventWaitQueue", opts)
+		' The worker keeps the quit event of its own start, so a new start cannot hide it.
+		Dim EventQuit As IntPtr = _hWndEventQuit
 
 		' The quit event is polled without waiting, and the queue is waited on for 100 ms, so
 		' StopTracking takes effect within about 100 ms.
-		While WaitForSingleObject(_hWndEventQuit, 0) <> WAIT_OBJECT_0
+		While WaitForSingleObject(EventQuit, 0) <> WAIT_OBJECT_0
 			If (WaitForSingleObject(MsgQueueWait, 100) = WAIT_OBJECT_0) Then
 
 				Dim dwFlags As Integer
@@ -189,7 +191,9 @@ Public Class PowerTracker
 			End If
 		End While
 
-
+		' StopTracking has set the quit event and is done with it; both handles end here.
+		CloseHanlde(MsgQueueWait)
+		CloseHanlde(EventQuit)
 	End Sub
 
 	Protected Declare Function CreateMsgQueue Lib "coredll" (ByVal Name As String, ByVal Options As PowerTracker.MSGQUEUEOPTIONS) As IntPtr

@@ -564,6 +564,8 @@ Public Class TabControl
             End Get
             Set(ByVal Value As Color)
                 _HeaderBackColor = Value
+                _HeaderBackBrush.Dispose()
+                _HeaderBackBrush = New SolidBrush(_HeaderBackColor)
                 Invalidate()
             End Set
         End Property

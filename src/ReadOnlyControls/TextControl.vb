@@ -324,7 +324,8 @@ Namespace ReadOnlyControls
 		Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
 			MyBase.OnMouseUp(e)
 			Dim IconRectangle As New Rectangle(ClientSize.Width - _ClosedSwitchIcon.Width - BORDER_PADDING, BORDER_PADDING, _ClosedSwitchIcon.Width, _ClosedSwitchIcon.Height)	 ' Pin location
-			If (IconRectangle.Contains(e.X, e.Y)) Then Return
+			' A drag released over the icon is still committed.
+			If (IconRectangle.Contains(e.X, e.Y)) AndAlso _DragDelta = 0 Then Return
 
 			Select Case e.Button
 				Case MouseButtons.Left
@@ -455,9 +456,13 @@ Namespace ReadOnlyControls
 		End Sub
 
 		Protected Sub OpenLink()
-			' UriBuilder adds a default http scheme to text that has none.
-			Dim Uri As New UriBuilder(Text)
-			Shell.Execute(Uri.Uri.AbsoluteUri)
+			' UriBuilder adds a default http scheme to text that has none. Text that makes no link,
+			' such as a host name with spaces, opens nothing.
+			Try
+				Dim Uri As New UriBuilder(Text)
+				Shell.Execute(Uri.Uri.AbsoluteUri)
+			Catch ex As UriFormatException
+			End Try
 		End Sub
 #End Region
 	End Class
