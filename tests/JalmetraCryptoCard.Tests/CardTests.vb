@@ -89,6 +89,33 @@ Public Class CardTests
         Next
     End Sub
 
+    <Test>
+    Public Sub LinkFieldOpensItsLinkOnATapAndTextThatMakesNoLinkOpensNothing()
+        Dim keyCard As KeyCard = CardFiles.LogOn(_Home)
+        Dim log As String = Environment.GetEnvironmentVariable("BROWSER_LOG")
+        Dim before As Integer = If(File.Exists(log), File.ReadAllLines(log).Length, 0)
+        Dim tapped As New List(Of String)
+        For Each site As String In {"my bank", "www.bank.example"}
+            Dim path As String = CardFiles.SaveCard(_Home, keyCard, "Title", "Bank", "Website", site)
+            Desktop.OnShown(Of CardEditor)(Sub(f)
+                                                 Dim link As Windows.Forms.Control = FieldControl(f, "Website")
+                                                 GetType(Windows.Forms.Control).GetMethod("OnMouseUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(link, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+                                                 tapped.Add(site)
+                                                 f.DialogResult = DialogResult.OK
+                                             End Sub)
+            Using editor As New CardEditor
+                editor.ExecuteDialog(Nothing, CardEditor.CardEditorMode.Reading, Card.Open(path, keyCard), path)
+            End Using
+        Next
+
+        Assert.That(tapped, [Is].EqualTo({"my bank", "www.bank.example"}))
+        Dim until As DateTime = DateTime.Now.AddSeconds(5)
+        Do While (Not File.Exists(log) OrElse File.ReadAllLines(log).Length < before + 1) AndAlso DateTime.Now < until
+            Threading.Thread.Sleep(50)
+        Loop
+        Assert.That(File.ReadAllLines(log).Skip(before), [Is].EqualTo({"http://www.bank.example/"}))
+    End Sub
+
     ''' <summary>
     ''' The program's start, whose ReadCard opens the card given as the one command-line argument.
     ''' </summary>
@@ -290,6 +317,27 @@ Public Class TemplateFileTests
         Assert.That(opened.Pages.Count, [Is].EqualTo(1))
         Assert.That(opened.Pages(0).Fields("Late"), [Is].Not.Null)
         Assert.That(opened.Pages(0).Fields("Early"), [Is].Null)
+    End Sub
+
+    <Test>
+    Public Sub CardWhosePageHasNoFieldsIsReadThenSwitchedToEditing()
+        Using file As New FileStream(_Path, FileMode.Create)
+            Dim writer As New System.IO.BinaryWriter(file)
+            writer.Write(AccountHeader())
+            writer.Write(CInt(TemplateFileTag.Page))
+            writer.Write("Empty")
+            writer.Write(1) : writer.Write("en") : writer.Write("Empty page")
+        End Using
+        Dim switched As Boolean = False
+        Desktop.OnShown(Of CardEditor)(Sub(f)
+                                             f.GetType().GetMethod("SwitchToEdit", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, Nothing)
+                                             switched = True
+                                             f.DialogResult = DialogResult.Cancel
+                                         End Sub)
+        Using editor As New CardEditor
+            editor.ExecuteDialog(Nothing, CardEditor.CardEditorMode.Reading, Card.Create(Template.Open(_Path)), _Path)
+        End Using
+        Assert.That(switched)
     End Sub
 
     ''' <summary>

@@ -396,6 +396,31 @@ Public Class ExplorerTests
             End Using
         End Sub
 
+        <Test>
+        Public Sub FoundCardsOfferNoNewCardAndResultsShowAfterTheHomeFolderIsSetAgain()
+            Dim home As String = NewHome()
+            NewCard(home, "Bank")
+            Using window As New Window
+                For Each time As Integer In {1, 2}
+                    Fill(Of FindDialog)("FileNameText", "Bank")
+                    window.Choose()
+                    window.Click("EditFindMenu")
+                    Assert.That(window.Nodes.Count, [Is].EqualTo(2))
+                    Assert.That(Texts(window.Nodes(1)), [Is].EqualTo({"Bank"}))
+                    If time = 2 Then Exit For
+
+                    window.Nodes(1).TreeView.SelectedNode = window.Nodes(1).Nodes(0)
+                    Assert.That(Desktop.Part(Of MenuItem)(window, "FileNewCardMenu").Enabled, [Is].False)
+                    Assert.That(Desktop.Part(Of ToolBarButton)(window, "NewCardButton").Enabled, [Is].False)
+                    window.Choose("Bank")
+                    Assert.That(Desktop.Part(Of MenuItem)(window, "FileNewCardMenu").Enabled)
+
+                    Fill(Of SetHomeFolderDialog)("HomeFolderText", home)
+                    window.Click("ToolsSetHomeFolderMenu")
+                Next
+            End Using
+        End Sub
+
     End Class
 
     <TestFixture, Apartment(Threading.ApartmentState.STA)>

@@ -164,6 +164,24 @@ Public Class CardFileTests
     End Sub
 
     <Test>
+    Public Sub KeyCardSavedBeforeATitleIsSetOpensWithAnEmptyTitle()
+        Dim saved As KeyCard = KeyCard.Create(System.IO.Path.Combine(_Home, "Untitled.cck"))
+        saved.Save("secret", False)
+        Assert.That(KeyCard.Open(saved.Path, "secret").Title, [Is].Empty)
+    End Sub
+
+    <Test>
+    Public Sub FileDialogWithoutAFileIconStillListsAndPicksTheFile()
+        Dim path As String = CardFiles.NewKeyCard(_Home, "secret").Path
+        Desktop.OnShown(Of OpenFileDialog)(Sub(f) CardFiles.PickFile(f, path))
+        Using dialog As New OpenFileDialog
+            dialog.Filter = "*.cck"
+            Assert.That(dialog.ExecuteDialog(Nothing))
+            Assert.That(dialog.FileName, [Is].EqualTo(path))
+        End Using
+    End Sub
+
+    <Test>
     Public Sub CardBodyOverSeveralBlocksComesBackWhole()
         Dim keyCard As KeyCard = CardFiles.NewKeyCard(_Home, "secret")
         Dim notes As String = String.Join(" ", Enumerable.Range(1, 1000).Select(Function(i) "Zeile " & i & " äß"))
