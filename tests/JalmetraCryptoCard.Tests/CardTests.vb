@@ -92,8 +92,7 @@ Public Class CardTests
     <Test>
     Public Sub LinkFieldOpensItsLinkOnATapAndTextThatMakesNoLinkOpensNothing()
         Dim keyCard As KeyCard = CardFiles.LogOn(_Home)
-        Dim log As String = Environment.GetEnvironmentVariable("BROWSER_LOG")
-        Dim before As Integer = If(File.Exists(log), File.ReadAllLines(log).Length, 0)
+        Dim before As Integer = Desktop.BrowsedCount()
         Dim tapped As New List(Of String)
         For Each site As String In {"my bank", "www.bank.example"}
             Dim path As String = CardFiles.SaveCard(_Home, keyCard, "Title", "Bank", "Website", site)
@@ -109,11 +108,7 @@ Public Class CardTests
         Next
 
         Assert.That(tapped, [Is].EqualTo({"my bank", "www.bank.example"}))
-        Dim until As DateTime = DateTime.Now.AddSeconds(5)
-        Do While (Not File.Exists(log) OrElse File.ReadAllLines(log).Length < before + 1) AndAlso DateTime.Now < until
-            Threading.Thread.Sleep(50)
-        Loop
-        Assert.That(File.ReadAllLines(log).Skip(before), [Is].EqualTo({"http://www.bank.example/"}))
+        Assert.That(Desktop.Browsed(before, 1), [Is].EqualTo({"http://www.bank.example/"}))
     End Sub
 
     ''' <summary>

@@ -94,6 +94,26 @@ Public Class Desktop
     End Sub
 
     ''' <summary>
+    ''' How many links the browser stand-in has logged so far.
+    ''' </summary>
+    Public Shared Function BrowsedCount() As Integer
+        Dim log As String = Environment.GetEnvironmentVariable("BROWSER_LOG")
+        Return If(File.Exists(log), File.ReadAllLines(log).Length, 0)
+    End Function
+
+    ''' <summary>
+    ''' The links logged after the first ones, once there are count of them or five seconds have
+    ''' passed: the browser stand-in runs as a process of its own.
+    ''' </summary>
+    Public Shared Function Browsed(ByVal before As Integer, ByVal count As Integer) As String()
+        Dim until As DateTime = DateTime.Now.AddSeconds(5)
+        Do While BrowsedCount() < before + count AndAlso DateTime.Now < until
+            Threading.Thread.Sleep(50)
+        Loop
+        Return File.ReadAllLines(Environment.GetEnvironmentVariable("BROWSER_LOG")).Skip(before).ToArray()
+    End Function
+
+    ''' <summary>
     ''' While a message box is open, a dialog's accept handler may still be running under it, so
     ''' steps wait for the next tick without one. A dialog whose step is still running (it opened
     ''' another dialog) takes no other step until that one is done.

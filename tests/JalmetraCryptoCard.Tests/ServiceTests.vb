@@ -148,8 +148,7 @@ Public Class ServiceTests
         <Test>
         Public Sub LicenseButtonShowsTheLicenseAndBothLinksReachTheBrowser()
             ExplorerTests.NewHome()
-            Dim log As String = Environment.GetEnvironmentVariable("BROWSER_LOG")
-            Dim before As Integer = If(File.Exists(log), File.ReadAllLines(log).Length, 0)
+            Dim before As Integer = Desktop.BrowsedCount()
             Dim license As String = Nothing
             Desktop.OnShown(Of AboutDialog)(Sub(f)
                                                 Desktop.Part(Of Button)(f, "LicenseButton").PerformClick()
@@ -167,12 +166,7 @@ Public Class ServiceTests
 
             Assert.That(Desktop.Done)
             Assert.That(license, [Is].EqualTo(ResourceManager.GetString("LicenseDialog.License.Text")))
-            Dim until As DateTime = DateTime.Now.AddSeconds(5)
-            Do While (Not File.Exists(log) OrElse File.ReadAllLines(log).Length < before + 2) AndAlso DateTime.Now < until
-                Threading.Thread.Sleep(50)
-            Loop
-            Assert.That(File.Exists(log))
-            Assert.That(File.ReadAllLines(log).Skip(before), [Is].EquivalentTo({ResourceManager.GetString("AboutDialog.HomePageButton.Text"), ResourceManager.GetString("AboutDialog.PayPalButton.URL")}))
+            Assert.That(Desktop.Browsed(before, 2), [Is].EquivalentTo({ResourceManager.GetString("AboutDialog.HomePageButton.Text"), ResourceManager.GetString("AboutDialog.PayPalButton.URL")}))
         End Sub
 
     End Class
