@@ -45,9 +45,9 @@ Public Class AboutDialog
 
     Protected Sub LicenseButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LicenseButton.Click
         ' ShowDialog does not dispose the form when it closes, so it is disposed explicitly here.
-        Dim d As LicenseDialog = New LicenseDialog
-        d.ShowDialog()
-        d.Dispose()
+        Dim licenseDialog As LicenseDialog = New LicenseDialog
+        licenseDialog.ShowDialog()
+        licenseDialog.Dispose()
     End Sub
 
     Protected Sub HomePageButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HomePageButton.Click

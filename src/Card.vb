@@ -245,23 +245,23 @@ Inherits CardHeader
 
         ' assign once loaded fields to template page
         Dim pageItem As TemplatePage
-        Dim templateField2 As TemplateField
+        Dim templateField As TemplateField
         ' Template fields missing from the file, for example ones added to the template later, are
         ' added with an empty value. Matching is by name only, whatever the page. Card fields the
         ' template lacks are kept.
         For Each pageItem In Me._Template.Pages
-          For Each templateField2 In pageItem.Fields
+          For Each templateField In pageItem.Fields
             Dim found As Boolean = False          
             Dim field As CardField
             For Each field In Me._Fields
-              If field.Name = templateField2.Name Then
+              If field.Name = templateField.Name Then
                 found = True 
               End If
             Next
             
             If Not found Then
               Dim templateCardField As New CardField()
-              templateCardField.Name = templateField2.Name
+              templateCardField.Name = templateField.Name
               templateCardField.Page = pageItem.Name
               templateCardField.Value = ""
               Me._Fields.Add(templateCardField) 

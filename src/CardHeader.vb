@@ -76,26 +76,26 @@ Public Class CardHeader
 		' order must match the file.
 		_Version = CType(Reader.ReadInt32(), CardVersion)
 
-		Dim TemplateGUID As String
+		Dim TemplateName As String
 		Select Case _Version
 			Case CardVersion.CryptoCard1
 				' Version 1 files have no key card id.
 				_KeyCardId = Nothing
 				_Encrypted = Reader.ReadBoolean()
-				TemplateGUID = Reader.ReadString()
-				_Template = Application.TemplateBuffer.TemplateIndex(TemplateGUID)
+				TemplateName = Reader.ReadString()
+				_Template = Application.TemplateBuffer.TemplateIndex(TemplateName)
 			Case CardVersion.CryptoCard2
 				' Version 2 stores the key card id before the encrypted flag.
 				_KeyCardId = Reader.ReadCryptoGuid()
 				_Encrypted = Reader.ReadBoolean()
-				TemplateGUID = Reader.ReadString()
-				_Template = Application.TemplateBuffer.TemplateIndex(TemplateGUID)
+				TemplateName = Reader.ReadString()
+				_Template = Application.TemplateBuffer.TemplateIndex(TemplateName)
 		End Select
 
 		' This also covers any version not listed above. For such a version nothing more is
 		' read and _Template stays Nothing on a new header.
 		If (_Template Is Nothing) Then
-			Throw New TemplateNotAvailableException(TemplateGUID)
+			Throw New TemplateNotAvailableException(TemplateName)
 		End If
 	End Sub
 #End Region

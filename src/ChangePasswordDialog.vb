@@ -77,7 +77,7 @@ Public Class ChangePasswordDialog
 
             cardKey = KeyCard.Open(Me.KeyCardPathText.Text, Me.OldPasswordText.Text)
 
-        Catch exC As CryptoException
+        Catch ex As CryptoException
 
             Application.ShowErrorMessage(ResourceManager.GetString("Message.0007"))
             e.Accept = False

@@ -83,25 +83,25 @@ Public Class CreateKeyCardDialog
         End If
 
 
-        Dim kc As KeyCard
+        Dim newKeyCard As KeyCard
         Try
             ' The typed extension is always replaced with .cck, so "Cards.txt" becomes
             ' folder\Cards.cck. The folder box is read-only and changes only through the
             ' browse button.
-            kc = KeyCard.Create(IO.Path.Combine(KeyCardFolderText.Text, IO.Path.GetFileNameWithoutExtension(KeyCardFileNameText.Text)) & "." & "cck")
+            newKeyCard = KeyCard.Create(IO.Path.Combine(KeyCardFolderText.Text, IO.Path.GetFileNameWithoutExtension(KeyCardFileNameText.Text)) & "." & "cck")
 
             ' Index 0 and 1 must stay in the same order as the items added at dialog start.
             ' The combo is hidden, so index 1 (AES/SHA256) is always used.
             Select Case KeyCardAlgCombo.SelectedIndex
                 Case 0
-                    kc.EncryptionAlgorithm = SymmetricProviders.DotNet_RC2
+                    newKeyCard.EncryptionAlgorithm = SymmetricProviders.DotNet_RC2
                 Case 1
-                    kc.EncryptionAlgorithm = SymmetricProviders.DotNet_AES
+                    newKeyCard.EncryptionAlgorithm = SymmetricProviders.DotNet_AES
             End Select
 
-            kc.Title = KeyCardTitleText.Text
+            newKeyCard.Title = KeyCardTitleText.Text
 
-            kc.Save(PasswordText.Text, False)
+            newKeyCard.Save(PasswordText.Text, False)
         Catch ex As KeyCardAlreadyExistsException
             Application.ShowErrorMessage(ResourceManager.GetString("Message.0004"))
             e.Accept = False
@@ -114,23 +114,23 @@ Public Class CreateKeyCardDialog
 
         ' This runs only after Save succeeded, so the settings never point at a card that
         ' failed to save.
-        Settings.CurrentSettings.KeyCardPath = kc.Path
-        Authentication.LogOn(kc)
+        Settings.CurrentSettings.KeyCardPath = newKeyCard.Path
+        Authentication.LogOn(newKeyCard)
 
         Application.ShowInformationMessage(ResourceManager.GetString("Message.0014"))
     End Sub
 
     Protected Sub KeyCardFolderButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles KeyCardFolderButton.Click
-        Dim fbd As New FolderBrowserDialog
-        fbd.Description = ResourceManager.GetString("UI.0005")
+        Dim folderDialog As New FolderBrowserDialog
+        folderDialog.Description = ResourceManager.GetString("UI.0005")
         ' If the user cancels, the previously shown folder stays unchanged.
-        If Not fbd.ExecuteDialog(Me) Then
-            fbd.Dispose()
+        If Not folderDialog.ExecuteDialog(Me) Then
+            folderDialog.Dispose()
             Exit Sub
         End If
 
-        fbd.Dispose()
-        KeyCardFolderText.Text = fbd.SelectedPath
+        folderDialog.Dispose()
+        KeyCardFolderText.Text = folderDialog.SelectedPath
     End Sub
 
 #End Region

@@ -119,11 +119,11 @@ Public Class FolderBrowserDialog
 #Region " Create TreeView Image List "
 
     Protected Sub CreateTreeImageList()
-        Dim flTree As New ImageList()
-        flTree.Images.Add(ResourceManager.GetIcon("MyDevice.ico"))
-        flTree.Images.Add(ResourceManager.GetIcon("ClosedFolder.ico"))
-        flTree.Images.Add(ResourceManager.GetIcon("OpenedFolder.ico"))
-        Me.Tree.ImageList = flTree
+        Dim treeImages As New ImageList()
+        treeImages.Images.Add(ResourceManager.GetIcon("MyDevice.ico"))
+        treeImages.Images.Add(ResourceManager.GetIcon("ClosedFolder.ico"))
+        treeImages.Images.Add(ResourceManager.GetIcon("OpenedFolder.ico"))
+        Me.Tree.ImageList = treeImages
     End Sub
 
 #End Region

@@ -125,7 +125,7 @@ Public Class KeyCard
 
         Dim sBody As MemoryStream = Nothing
 
-        Dim cPtr As CryptoService = Nothing
+        Dim crypto As CryptoService = Nothing
 
         Dim stream As System.IO.FileStream = Nothing
 
@@ -147,9 +147,9 @@ Public Class KeyCard
 
             sBody = New MemoryStream
 
-            cPtr = New CryptoService(password)
+            crypto = New CryptoService(password)
 
-            cPtr.Decrypt(stream, sBody)
+            crypto.Decrypt(stream, sBody)
 
             sBody.Seek(0, SeekOrigin.Begin)
 
@@ -163,9 +163,9 @@ Public Class KeyCard
 
         Finally
 
-            If Not cPtr Is Nothing Then
+            If Not crypto Is Nothing Then
 
-                cPtr.Dispose()
+                crypto.Dispose()
 
             End If
 
@@ -197,7 +197,7 @@ Public Class KeyCard
 
         Dim sBody As MemoryStream = New MemoryStream
 
-        Dim ptr As CryptoService
+        Dim crypto As CryptoService
 
         Me.SerializeHeader(sHeader)
 
@@ -215,17 +215,17 @@ Public Class KeyCard
 
                 Case KeyCard.KEYCARD_ALGORITHM_RC2_MD5
 
-                    ptr = New CryptoService(password)
+                    crypto = New CryptoService(password)
 
                 Case KeyCard.KEYCARD_ALGORITHM_AES_SHA256
 
-                    ptr = New CryptoService(password)
+                    crypto = New CryptoService(password)
 
             End Select
 
             sBody.Seek(0, SeekOrigin.Begin)
 
-            ptr.Encrypt(sBody, stream)
+            crypto.Encrypt(sBody, stream)
 
         Catch ex As Exception
 
@@ -236,9 +236,9 @@ Public Class KeyCard
             sBody.Close()
             sHeader.Close()
 
-            If Not ptr Is Nothing Then
+            If Not crypto Is Nothing Then
 
-                ptr.Dispose()
+                crypto.Dispose()
 
             End If
 
@@ -258,36 +258,36 @@ Public Class KeyCard
 
     Protected Sub SerializeHeader(ByVal stream As Stream)
 
-        Dim stw As New BinaryWriter(stream)
+        Dim writer As New BinaryWriter(stream)
 
-        stw.Write(CInt(KeyCardVersion.CryptoCard2))
-        stw.Write(_Id)
-        stw.Write(_EncryptionAlgorithm)
+        writer.Write(CInt(KeyCardVersion.CryptoCard2))
+        writer.Write(_Id)
+        writer.Write(_EncryptionAlgorithm)
 
     End Sub
 
     Protected Sub SerializeBody(ByVal stream As Stream)
 
-        Dim stw As New BinaryWriter(stream)
+        Dim writer As New BinaryWriter(stream)
 
-        stw.Write(_Key)
-        stw.Write(_Created)
-        stw.Write(If(_Title, String.Empty))
+        writer.Write(_Key)
+        writer.Write(_Created)
+        writer.Write(If(_Title, String.Empty))
 
     End Sub
 
     Protected Sub DeserializeHeader(ByVal stream As Stream)
 
-        Dim str As New BinaryReader(stream)
+        Dim reader As New BinaryReader(stream)
 
-        _Version = CType(str.ReadInt32, KeyCardVersion)
+        _Version = CType(reader.ReadInt32, KeyCardVersion)
 
         Select Case _Version
 
             Case KeyCardVersion.CryptoCard2
 
-                _Id = str.ReadCryptoGuid()
-                _EncryptionAlgorithm = str.ReadInt16()
+                _Id = reader.ReadCryptoGuid()
+                _EncryptionAlgorithm = reader.ReadInt16()
 
         End Select
 
@@ -295,19 +295,19 @@ Public Class KeyCard
 
     Protected Sub DeserializeBody(ByVal stream As Stream)
 
-        Dim str As New BinaryReader(stream)
+        Dim reader As New BinaryReader(stream)
 
         Select Case _Version
 
             Case KeyCardVersion.CryptoCard1
 
-                _Key = str.ReadCryptoGuid()
+                _Key = reader.ReadCryptoGuid()
 
             Case KeyCardVersion.CryptoCard2
 
-                _Key = str.ReadCryptoGuid()
-                _Created = str.ReadDateTime()
-                _Title = str.ReadString()
+                _Key = reader.ReadCryptoGuid()
+                _Created = reader.ReadDateTime()
+                _Title = reader.ReadString()
 
         End Select
 

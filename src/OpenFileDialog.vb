@@ -180,11 +180,11 @@ Public Class OpenFileDialog
     ''' closed folder, 2 opened folder.
     ''' </summary>
     Protected Sub CreateTreeImageList()
-        Dim flTree As New ImageList()
-        flTree.Images.Add(ResourceManager.GetIcon("MyDevice.ico"))
-        flTree.Images.Add(ResourceManager.GetIcon("ClosedFolder.ico"))
-        flTree.Images.Add(ResourceManager.GetIcon("OpenedFolder.ico"))
-        Me.Tree.ImageList = flTree
+        Dim treeImages As New ImageList()
+        treeImages.Images.Add(ResourceManager.GetIcon("MyDevice.ico"))
+        treeImages.Images.Add(ResourceManager.GetIcon("ClosedFolder.ico"))
+        treeImages.Images.Add(ResourceManager.GetIcon("OpenedFolder.ico"))
+        Me.Tree.ImageList = treeImages
     End Sub
 
 #End Region
@@ -205,9 +205,9 @@ Public Class OpenFileDialog
 
         ' This list is built here, not in the constructor, so a FileIcon assigned after
         ' construction is still used.
-        Dim flView As New ImageList()
-        If _FileIcon IsNot Nothing Then flView.Images.Add(_FileIcon)
-        Me.View.SmallImageList = flView
+        Dim viewImages As New ImageList()
+        If _FileIcon IsNot Nothing Then viewImages.Images.Add(_FileIcon)
+        Me.View.SmallImageList = viewImages
 
         Dim nodeRoot As New RootNode(New DirectoryInfo("\"))
         Me.Tree.Nodes.Add(nodeRoot)
@@ -224,8 +224,8 @@ Public Class OpenFileDialog
     End Sub
 
     Protected Sub _CommonDialog_DialogAccepted() Handles _CommonDialog.DialogAccepted
-        Dim fiSelected As FileItem = View.Items(View.SelectedIndices(0))
-        _FileName = fiSelected.InnerFile.FullName
+        Dim selectedItem As FileItem = View.Items(View.SelectedIndices(0))
+        _FileName = selectedItem.InnerFile.FullName
     End Sub
 
 #End Region

@@ -8,7 +8,7 @@ Public Class PageLine
     Public Enum LabelStyleEnum
         None
         Beside
-        Abobe
+        Above
     End Enum
 
     Public Enum LineStyleEnum
@@ -175,14 +175,14 @@ Public Class Page
                     Select Case Settings.CurrentSettings.LabelLocation
                         Case Settings.LabelLocationEnum.Default
                             If multiline Then
-                                currentLine.LabelStyle = PageLine.LabelStyleEnum.Abobe
+                                currentLine.LabelStyle = PageLine.LabelStyleEnum.Above
                             Else
                                 currentLine.LabelStyle = PageLine.LabelStyleEnum.Beside
                             End If
                         Case Settings.LabelLocationEnum.Beside
                             currentLine.LabelStyle = PageLine.LabelStyleEnum.Beside
                         Case Settings.LabelLocationEnum.Above
-                            currentLine.LabelStyle = PageLine.LabelStyleEnum.Abobe
+                            currentLine.LabelStyle = PageLine.LabelStyleEnum.Above
                     End Select
 
                     Dim captionLabel As New Label
@@ -239,7 +239,7 @@ Public Class Page
                     currentLine.InnerLabel.Size = New Size(_LabelWidth, SINGLELINE_HEIGHT)
                     currentLine.InnerControl.Location = New Point(PAGE_PADDING + _LabelWidth + LABEL_HORIZONTAL_SPACING, y)
                     currentLine.InnerControl.Width = Me.ClientSize.Width - PAGE_PADDING * 2 - _LabelWidth - LABEL_HORIZONTAL_SPACING
-                Case PageLine.LabelStyleEnum.Abobe
+                Case PageLine.LabelStyleEnum.Above
                     currentLine.InnerLabel.Location = New Point(PAGE_PADDING, y)
                     currentLine.InnerLabel.Size = New Size(Me.ClientSize.Width - PAGE_PADDING * 2, LABEL_HEIGHT)
                     currentLine.InnerControl.Location = New Point(PAGE_PADDING, y + LABEL_HEIGHT + LABEL_VERTICAL_SPACING)
@@ -378,7 +378,7 @@ Public Class Page
                 Case PageLine.LabelStyleEnum.Beside
                     currentLine.InnerLabel.Size = New Size(_LabelWidth, SINGLELINE_HEIGHT)
                     controlSize.Width = Me.ClientSize.Width - PAGE_PADDING * 2 - _LabelWidth - LABEL_HORIZONTAL_SPACING
-                Case PageLine.LabelStyleEnum.Abobe
+                Case PageLine.LabelStyleEnum.Above
                     currentLine.InnerLabel.Size = New Size(Me.ClientSize.Width - PAGE_PADDING * 2, LABEL_HEIGHT)
                     controlSize.Width = Me.ClientSize.Width - PAGE_PADDING * 2
             End Select

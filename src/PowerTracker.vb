@@ -126,18 +126,18 @@ Public Class PowerTracker
 		Try
 			' This handle is the write side. The worker thread opens the same queue name with
 			' read access.
-			_hWndQueue = CreateMsgQueue("PowerEventWaitQueue", New MSGQUEUEOPTIONS)
+			_hQueue = CreateMsgQueue("PowerEventWaitQueue", New MSGQUEUEOPTIONS)
 		Catch ex As Exception
 			Throw New NotSupportedException
 		End Try
 		' The quit event must exist before the thread starts, because the loop's first wait
 		' uses it. Manual reset keeps it signaled once set.
-		_hWndEventQuit = CreateEvent(0, True, False, Nothing)
+		_hEventQuit = CreateEvent(0, True, False, Nothing)
 
-		_PoolingThread = New Thread(AddressOf WaitThreadProc)
-		_PoolingThread.Start()
+		_PollingThread = New Thread(AddressOf WaitThreadProc)
+		_PollingThread.Start()
 		' Notifications are delivered to the write-side queue created above.
-		_hWndRequestPowerNotifications = RequestPowerNotifications(_hWndQueue, PowerEventType.PBT_TRANSITION Or PowerEventType.PBT_RESUME Or PowerEventType.PBT_POWERSTATUSCHANGE)
+		_hPowerNotifications = RequestPowerNotifications(_hQueue, PowerEventType.PBT_TRANSITION Or PowerEventType.PBT_RESUME Or PowerEventType.PBT_POWERSTATUSCHANGE)
 
 	End Sub
 
@@ -148,19 +148,19 @@ Public Class PowerTracker
 		Try
 			' Notifications stop before the quit event is set. Errors during shutdown are
 			' ignored.
-			StopPowerNotifications(_hWndRequestPowerNotifications)
-			EventModify(_hWndEventQuit, EVENT_SET)
-			CloseHanlde(_hWndQueue)
+			StopPowerNotifications(_hPowerNotifications)
+			EventModify(_hEventQuit, EVENT_SET)
+			CloseHandle(_hQueue)
 		Catch ex As Exception
 
 		End Try
 
 	End Sub
 
-	Protected Shared _hWndRequestPowerNotifications As IntPtr
-	Protected Shared _hWndEventQuit As IntPtr
-	Protected Shared _PoolingThread As Thread
-	Protected Shared _hWndQueue As IntPtr
+	Protected Shared _hPowerNotifications As IntPtr
+	Protected Shared _hEventQuit As IntPtr
+	Protected Shared _PollingThread As Thread
+	Protected Shared _hQueue As IntPtr
 
 	Protected Shared Sub WaitThreadProc()
 		Dim MsgQueueWait As IntPtr
@@ -168,7 +168,7 @@ Public Class PowerTracker
 		opts.bReadAccess = 1
 		MsgQueueWait = CreateMsgQueue("PowerEventWaitQueue", opts)
 		' The worker keeps the quit event of its own start, so a new start cannot hide it.
-		Dim EventQuit As IntPtr = _hWndEventQuit
+		Dim EventQuit As IntPtr = _hEventQuit
 
 		' The quit event is polled without waiting, and the queue is waited on for 100 ms, so
 		' StopTracking takes effect within about 100 ms.
@@ -192,15 +192,15 @@ Public Class PowerTracker
 		End While
 
 		' StopTracking has set the quit event and is done with it; both handles end here.
-		CloseHanlde(MsgQueueWait)
-		CloseHanlde(EventQuit)
+		CloseHandle(MsgQueueWait)
+		CloseHandle(EventQuit)
 	End Sub
 
 	Protected Declare Function CreateMsgQueue Lib "coredll" (ByVal Name As String, ByVal Options As PowerTracker.MSGQUEUEOPTIONS) As IntPtr
 	Protected Declare Function ReadMsgQueue Lib "coredll" (ByVal hMsgQ As IntPtr, ByVal lpBuffer() As Byte, ByVal cbBufferSize As Integer, ByRef lpNumberOfBytesRead As Integer, ByVal dwTimeout As Integer, ByRef pdwFlags As Integer) As Boolean
 	Protected Declare Function CreateEvent Lib "coredll" (ByVal dwReserved1 As Integer, ByVal bManualReset As Boolean, ByVal bInitialState As Boolean, <MarshalAs(UnmanagedType.LPStr)> ByVal Name As String) As IntPtr
 	Protected Declare Function EventModify Lib "coredll" (ByVal hEvent As IntPtr, ByVal func As Integer) As Boolean
-	Protected Declare Function CloseHanlde Lib "coredll" Alias "CloseHandle" (ByVal h As IntPtr) As Boolean
+	Protected Declare Function CloseHandle Lib "coredll" (ByVal h As IntPtr) As Boolean
 	Protected Declare Function RequestPowerNotifications Lib "coredll" (ByVal hMsgQ As IntPtr, ByVal Flags As PowerTracker.PowerEventType) As IntPtr
 	Protected Declare Function StopPowerNotifications Lib "coredll" (ByVal h As IntPtr) As Boolean
 	Protected Declare Function WaitForSingleObject Lib "coredll" (ByVal hHandle As IntPtr, ByVal dwMilliseconds As Integer) As Integer

@@ -62,16 +62,16 @@ Public Class Registry
 
 		Public Function CreateSubKey(ByVal subkey As String) As RegistryKey
 			If CheckHKey() Then
-				Dim Disp As Integer
-				Dim Reserved As Integer
-				Disp = 0
-				Reserved = 0
-				If CBool(WinAPI.RegCreateKeyEx(_Handle, subkey, 0, Nothing, 0, 0, IntPtr.Zero, Disp, Reserved) = 0) Then
-					' Disp holds the new key's handle. Names are built by appending, so
+				Dim Key As Integer
+				Dim Disposition As Integer
+				Key = 0
+				Disposition = 0
+				If CBool(WinAPI.RegCreateKeyEx(_Handle, subkey, 0, Nothing, 0, 0, IntPtr.Zero, Key, Disposition) = 0) Then
+					' Key holds the new key's handle. Names are built by appending, so
 					' "\HKEY_LOCAL_MACHINE" and "Software" give
 					' "\HKEY_LOCAL_MACHINE\Software". The new key takes this key's writable
 					' flag.
-					CreateSubKey = New RegistryKey(Disp, _Name & "\" & subkey, _Writable, False)
+					CreateSubKey = New RegistryKey(Key, _Name & "\" & subkey, _Writable, False)
 				Else
 					Throw New ExternalException()
 				End If
@@ -126,16 +126,16 @@ Public Class Registry
 		Public Function GetValue(ByVal name As String, ByVal defaultValue As Object) As Object
 			Dim KeyType As WinAPI.RegistryKeyType
 			If CheckHKey() Then
-				Dim Reserved As Integer
-				Reserved = 0
-				' The first query passes no buffer, to learn the data size in Reserved. Only
+				Dim Size As Integer
+				Size = 0
+				' The first query passes no buffer, to learn the data size. Only
 				' the result 87 falls back to defaultValue.
-				If CBool(WinAPI.RegQueryValueEx(_Handle, name, 0, KeyType, Nothing, Reserved) = 87) Then
+				If CBool(WinAPI.RegQueryValueEx(_Handle, name, 0, KeyType, Nothing, Size) = 87) Then
 					Return defaultValue
 				End If
 				Dim Buffer() As Byte
-				ReDim Buffer(Reserved)
-				WinAPI.RegQueryValueEx(_Handle, name, 0, KeyType, Buffer, Reserved)
+				ReDim Buffer(Size)
+				WinAPI.RegQueryValueEx(_Handle, name, 0, KeyType, Buffer, Size)
 				Select Case KeyType
 					Case WinAPI.RegistryKeyType.Binary 'REG_BINARY
 						Return Buffer
@@ -145,11 +145,11 @@ Public Class Registry
 						Return BitConverter.ToUInt32(Buffer, 0)
 					Case WinAPI.RegistryKeyType.String, _
 					WinAPI.RegistryKeyType.ExpandString 'REG_SZ, REG_EXPAND_SZ
-						Return System.Text.Encoding.Unicode.GetString(Buffer, 0, Reserved).TrimEnd(Chr(0))
+						Return System.Text.Encoding.Unicode.GetString(Buffer, 0, Size).TrimEnd(Chr(0))
 					Case WinAPI.RegistryKeyType.MultiString 'REG_MULTI_SZ
 						' Trailing nulls are trimmed before splitting, so "a", null, "b",
 						' null, null gives {"a", "b"}.
-						Return System.Text.Encoding.Unicode.GetString(Buffer, 0, Reserved).TrimEnd(Chr(0)).Split(Chr(0))
+						Return System.Text.Encoding.Unicode.GetString(Buffer, 0, Size).TrimEnd(Chr(0)).Split(Chr(0))
 					Case Else
 						Return defaultValue
 				End Select
@@ -165,7 +165,7 @@ Public Class Registry
 				If CheckHKey() Then
 					Dim Type As WinAPI.RegistryKeyType
 					Dim Buffer() As Byte
-					Dim Reserved As Integer
+					Dim Result As Integer
 					Dim Size As Integer
 					Type = Nothing
 					' Matched on the exact type name, so only String, Byte() and Integer are
@@ -186,8 +186,8 @@ Public Class Registry
 							Throw New ArgumentException()
 					End Select
 					Size = Buffer.Length
-					Reserved = WinAPI.RegSetValueEx(_Handle, name, 0, Type, Buffer, Size)
-					If Reserved <> 0 Then
+					Result = WinAPI.RegSetValueEx(_Handle, name, 0, Type, Buffer, Size)
+					If Result <> 0 Then
 						Throw New ExternalException()
 					End If
 				Else

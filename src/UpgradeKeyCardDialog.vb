@@ -67,7 +67,7 @@ Public Class UpgradeKeyCardDialog
 
             cardKey = KeyCard.Open(Me.KeyCardPathText.Text, Me.PasswordText.Text, True)
 
-        Catch exC As CryptoException
+        Catch ex As CryptoException
 
             Application.ShowErrorMessage(ResourceManager.GetString("Message.0007"))
             e.Accept = False

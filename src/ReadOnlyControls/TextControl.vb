@@ -356,7 +356,7 @@ Namespace ReadOnlyControls
 			' The rectangle starts above the top by the scroll amount and grows by the same
 			' amount, so lower lines still wrap into view. Scroll -30 with height 100 gives y =
 			' -30 and height 126.
-			Dim StringMeasure As New RectangleF(0, _CurrentScroll + _DragDelta, ClientSize.Width - BORDER_PADDING * 2, -(_CurrentScroll + _DragDelta) + ClientSize.Height - BORDER_PADDING * 2) ' Text location
+			Dim TextRect As New RectangleF(0, _CurrentScroll + _DragDelta, ClientSize.Width - BORDER_PADDING * 2, -(_CurrentScroll + _DragDelta) + ClientSize.Height - BORDER_PADDING * 2) ' Text location
 
 			Dim BufferText As String
 			If (Me.Protected And _Hidden) Then
@@ -370,7 +370,7 @@ Namespace ReadOnlyControls
 			Else
 				BufferGraphicsSurface.Clear(BackColor)
 			End If
-			BufferGraphicsSurface.DrawString(BufferText, MyBase.Font, _ForeBrush, StringMeasure)
+			BufferGraphicsSurface.DrawString(BufferText, MyBase.Font, _ForeBrush, TextRect)
 			e.Graphics.DrawImage(BufferBitmap, BORDER_PADDING, BORDER_PADDING)
 
 			If ([Protected]) Then

@@ -60,9 +60,9 @@ Namespace Xml
         ''' for example by LocateRoot.
         ''' </summary>
         Public Function LocateNode(ByVal name As String) As Boolean
-            For Each _node As System.Xml.XmlNode In _CurrentNode.ChildNodes
-                If StrComp(_node.Name, name) = 0 Then
-                    _CurrentNode = _node
+            For Each node As System.Xml.XmlNode In _CurrentNode.ChildNodes
+                If StrComp(node.Name, name) = 0 Then
+                    _CurrentNode = node
                     Return True
                 End If
             Next
@@ -73,11 +73,11 @@ Namespace Xml
         ''' Children that lack the attribute are skipped.
         ''' </summary>
         Public Function LocateNode(ByVal name As String, ByVal attributeName As String, ByVal attributeValue As String) As Boolean
-            For Each _node As System.Xml.XmlNode In _CurrentNode.ChildNodes
-                If StrComp(_node.Name, name) = 0 Then
-                    If Not _node.Attributes(attributeName) Is Nothing _
-                        AndAlso StrComp(_node.Attributes(attributeName).Value, attributeValue) = 0 Then
-                        _CurrentNode = _node
+            For Each node As System.Xml.XmlNode In _CurrentNode.ChildNodes
+                If StrComp(node.Name, name) = 0 Then
+                    If Not node.Attributes(attributeName) Is Nothing _
+                        AndAlso StrComp(node.Attributes(attributeName).Value, attributeValue) = 0 Then
+                        _CurrentNode = node
                         Return True
                     End If
                 End If
