@@ -122,7 +122,7 @@ Public Class AuthenticationDialog
     Dim openFileDialog As OpenFileDialog
     openFileDialog = New OpenFileDialog
     openFileDialog.Title = ResourceManager.GetString("UI.0004")
-    openFileDialog.Filter = ResourceManager.GetString("Constant.0005", New String() {"cck"})
+    openFileDialog.Filter = ResourceManager.GetString("Constant.0005", New String() {Application.KEY_CARD_EXTENSION})
     openFileDialog.FileIcon = ResourceManager.GetIcon("KeyCard.ico")
     ' On cancel the current key card path stays as it was.
     If Not openFileDialog.ExecuteDialog(Me) Then

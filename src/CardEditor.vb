@@ -157,7 +157,7 @@ Public Partial Class CardEditor
             Case CardEditorMode.Creating
                 Me.PopulateCurrentCard()
                 ' For example, folder "\Cards" and default name "Bank" give "\Cards\Bank.ccd".
-                Dim path As String = System.IO.Path.Combine(Me._CardPath, Me._Card.GetDefaultName) & "." & "ccd"
+                Dim path As String = System.IO.Path.Combine(Me._CardPath, Me._Card.GetDefaultName) & "." & Application.CARD_EXTENSION
                 If Not Me.SaveCurrentCard(path) Then
                     e.Accept = False
                 End If

@@ -117,7 +117,7 @@ Public Class ChangePasswordDialog
 
         fileDialog.Title = ResourceManager.GetString("UI.0004")
         fileDialog.FileIcon = ResourceManager.GetIcon("KeyCard.ico")
-        fileDialog.Filter = ResourceManager.GetString("Constant.0005", "cck")
+        fileDialog.Filter = ResourceManager.GetString("Constant.0005", Application.KEY_CARD_EXTENSION)
 
         If Not fileDialog.ExecuteDialog(Me) Then
 

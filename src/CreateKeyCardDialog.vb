@@ -88,7 +88,7 @@ Public Class CreateKeyCardDialog
             ' The typed extension is always replaced with .cck, so "Cards.txt" becomes
             ' folder\Cards.cck. The folder box is read-only and changes only through the
             ' browse button.
-            newKeyCard = KeyCard.Create(IO.Path.Combine(KeyCardFolderText.Text, IO.Path.GetFileNameWithoutExtension(KeyCardFileNameText.Text)) & "." & "cck")
+            newKeyCard = KeyCard.Create(IO.Path.Combine(KeyCardFolderText.Text, IO.Path.GetFileNameWithoutExtension(KeyCardFileNameText.Text)) & "." & Application.KEY_CARD_EXTENSION)
 
             ' Index 0 and 1 must stay in the same order as the items added at dialog start.
             ' The combo is hidden, so index 1 (AES/SHA256) is always used.

@@ -63,7 +63,7 @@ Public Class CryptoService
     ' ----------------------------------------------------------------
     Protected Overridable Sub CreateHash(ByVal key As Byte())
         If Not WinAPI.CryptCreateHash(_hProv, _
-                                      &H8003, _
+                                      WinAPI.CALG_MD5, _
                                       IntPtr.Zero, _
                                       0, _
                                       _hHash) Then _

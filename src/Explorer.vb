@@ -897,7 +897,7 @@ Public Class Explorer
     Try
       folders = explorerFolder.InnerFolder.GetDirectories()
       ' Only *.ccd files are listed as cards; other files in the folder are ignored.
-      files = explorerFolder.InnerFolder.GetFiles("*.ccd")
+      files = explorerFolder.InnerFolder.GetFiles("*." & Application.CARD_EXTENSION)
     Catch ex As Exception
       explorerFolder.Populated = False
       Return
@@ -1000,7 +1000,7 @@ Public Class Explorer
     Try
       ' The user edits the name without its extension, so ".ccd" is appended: "Bank" in folder D
       ' becomes D\Bank.ccd. The node text stays without the extension.
-      explorerFile.InnerFile.MoveTo(System.IO.Path.Combine(explorerFile.InnerFile.Directory.FullName, dialog.Name) & "." & "ccd")
+      explorerFile.InnerFile.MoveTo(System.IO.Path.Combine(explorerFile.InnerFile.Directory.FullName, dialog.Name) & "." & Application.CARD_EXTENSION)
     Catch ex As Exception
       ' Could not move the file.
       Application.ShowErrorMessage(ResourceManager.GetString("Message.0042"))
@@ -1295,9 +1295,9 @@ Public Class Explorer
     ' An empty name matches every card. Otherwise the text may sit anywhere before the
     ' extension: "bank" gives *bank*.ccd, which matches mybank2.ccd.
     If fileName = "" Then
-      searchName = "*.ccd"
+      searchName = "*." & Application.CARD_EXTENSION
     Else
-      searchName = "*" & fileName & "*.ccd"
+      searchName = "*" & fileName & "*." & Application.CARD_EXTENSION
     End If
     Dim file As FileInfo
     ' With no content to look for, cards are only listed by name and never opened, so no logon

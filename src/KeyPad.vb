@@ -246,8 +246,8 @@ Protected Overloads Overrides Sub OnPaint(ByVal e As PaintEventArgs)
   For Each padButton As KeyPadButton In Me._Buttons
     ' Insets each cell by 1 pixel on every side, leaving a 2-pixel gap between neighbours. The
     ' first cell becomes 78x28 at (1,1).
-    Dim buttonRect As New Rectangle(column * buttonSize.Width + 1, row * buttonSize.Height + 1, _
-    buttonSize.Width - 2, buttonSize.Height - 2)  
+    Dim buttonRect As New Rectangle(column * buttonSize.Width + BUTTON_BORDER_WIDTH, row * buttonSize.Height + BUTTON_BORDER_WIDTH, _
+    buttonSize.Width - BUTTON_BORDER_WIDTH * 2, buttonSize.Height - BUTTON_BORDER_WIDTH * 2)  
     padButton.ButtonRect = buttonRect  
     e.Graphics.FillRectangle(Me._ButtonBackBrush, buttonRect)    
     ' Centers the icon in the cell, so every button must have an Icon.

@@ -130,7 +130,7 @@ Public Class Registry
 				Size = 0
 				' The first query passes no buffer, to learn the data size. Only
 				' the result 87 falls back to defaultValue.
-				If CBool(WinAPI.RegQueryValueEx(_Handle, name, 0, KeyType, Nothing, Size) = 87) Then
+				If CBool(WinAPI.RegQueryValueEx(_Handle, name, 0, KeyType, Nothing, Size) = WinAPI.ERROR_INVALID_PARAMETER) Then
 					Return defaultValue
 				End If
 				Dim Buffer() As Byte

@@ -713,7 +713,7 @@ Public Class TabControl
                             e.Graphics.DrawString(page.Title, _
                                 _HighlightFont, _
                                 _HighlightForeBrush, _
-                                page.TabRect.X + 4, _
+                                page.TabRect.X + LABEL_PADDING, _
                                 CLng(ClientSize.Height - tabSize.Height) \ 2)
 
                         End If
@@ -727,12 +727,12 @@ Public Class TabControl
                         page.TabRect = New Rectangle(tabLeft, 0, CInt(LABEL_PADDING * 2 + tabSize.Width), ClientSize.Height)
 
                         '' check if the tab is within the visible area.
-                        If (page.TabRect.Right + 16 <= ClientSize.Width) Then
+                        If (page.TabRect.Right + CONTEXT_MENU_ICON_WIDTH <= ClientSize.Width) Then
                             '' draw the non-highlight label
                             e.Graphics.DrawString(page.Title, _
                                 _HeaderFont, _
                                 _HeaderForeBrush, _
-                                page.TabRect.X + 4, _
+                                page.TabRect.X + LABEL_PADDING, _
                                 CLng(ClientSize.Height - tabSize.Height) \ 2)
 
                         End If

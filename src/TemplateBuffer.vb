@@ -25,7 +25,7 @@ Public Class TemplateBuffer
 
     Dim templateFile As FileInfo
 
-    For Each templateFile In folder.GetFiles("*.cct")
+    For Each templateFile In folder.GetFiles("*." & Application.TEMPLATE_EXTENSION)
 
       ' A bad file is reported by name and skipped, and the remaining files still load.
       Try

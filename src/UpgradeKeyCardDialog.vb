@@ -113,7 +113,7 @@ Public Class UpgradeKeyCardDialog
 
         fileDialog.Title = ResourceManager.GetString("UI.0004")
         fileDialog.FileIcon = ResourceManager.GetIcon("KeyCard.ico")
-        fileDialog.Filter = ResourceManager.GetString("Constant.0005", "cck")
+        fileDialog.Filter = ResourceManager.GetString("Constant.0005", Application.KEY_CARD_EXTENSION)
 
         If Not fileDialog.ExecuteDialog(Me) Then
 

@@ -11,9 +11,9 @@ Namespace Jalmetra.CryptoCard
         Public Const PROV_RSA_FULL As Integer = 1
         Public Const CRYPT_VERIFYCONTEXT As Integer = &HF0000000
         Public Const CALG_RC2 As Integer = &H6602
+        Public Const CALG_MD5 As Integer = &H8003
         Public Const CRYPT_EXPORTABLE As Integer = 1
 
-        Protected Const CALG_MD5 As Integer = &H8003
         Protected Const RC2_BLOCK_SIZE As Integer = 8
 #End Region
 
@@ -31,7 +31,7 @@ Namespace Jalmetra.CryptoCard
         Protected Const ERROR_FILE_NOT_FOUND As Integer = 2
         Protected Const ERROR_ACCESS_DENIED As Integer = 5
         Protected Const ERROR_INVALID_HANDLE As Integer = 6
-        Protected Const ERROR_INVALID_PARAMETER As Integer = 87
+        Public Const ERROR_INVALID_PARAMETER As Integer = 87
         Protected Const ERROR_MORE_DATA As Integer = 234
 
         Protected Const REG_CREATED_NEW_KEY As Integer = 1
