@@ -124,8 +124,7 @@ Public Class Application
     ''' folder that the log file is written to.
     ''' </summary>
     Protected Shared Function GetDefaultHomeFolder() As String
-        Dim home As String = System.IO.Path.Combine(WinAPI.GetSpecialFolderPath(5), ResourceManager.GetString("Constant.0002"))
-        Return home
+        Return System.IO.Path.Combine(WinAPI.GetSpecialFolderPath(5), ResourceManager.GetString("Constant.0002"))
     End Function
 
     Public Shared ReadOnly Property TemplateBuffer() As TemplateBuffer

@@ -95,7 +95,7 @@ Public Class CryptoService
             Dim currentBuffer() As Byte = buffer.Clone()
             Dim currentBufferLength As Integer = bufferLength
             bufferLength = sourceStream.Read(buffer, 0, BLOCK_SIZE)
-            Dim encryptedBuffer() As Byte = EncryptBlock(currentBuffer, CInt(currentBufferLength), bufferLength = 0)
+            Dim encryptedBuffer() As Byte = EncryptBlock(currentBuffer, currentBufferLength, bufferLength = 0)
             destinationStream.Write(encryptedBuffer, 0, encryptedBuffer.Length)
         Loop
     End Sub

@@ -711,7 +711,7 @@ Public Class Explorer
     Dim CardEditor As New CardEditor
 
     ' Edit the card.
-    If Not CardEditor.ExecuteDialog(Me, CardEditor.CardEditorMode.Creating, newCard, CType(explorerFolder.InnerFolder, System.IO.FileSystemInfo).FullName) Then
+    If Not CardEditor.ExecuteDialog(Me, CardEditor.CardEditorMode.Creating, newCard, explorerFolder.InnerFolder.FullName) Then
       CardEditor.Dispose()
       Tree.Focus()
       Return
@@ -743,7 +743,7 @@ Public Class Explorer
     Dim cardEditor As New CardEditor
 
     ' Read the card.
-    cardEditor.ExecuteDialog(Me, CardEditor.CardEditorMode.Reading, card, CType(explorerFile.InnerFile, System.IO.FileSystemInfo).FullName)
+    cardEditor.ExecuteDialog(Me, CardEditor.CardEditorMode.Reading, card, explorerFile.InnerFile.FullName)
     cardEditor.Dispose()
 
     ' Set the focus so that the file icon will update.
@@ -759,7 +759,7 @@ Public Class Explorer
     Dim cardEditor As New CardEditor
 
     ' Edit the card.
-    cardEditor.ExecuteDialog(Me, CardEditor.CardEditorMode.Editing, card, CType(explorerFile.InnerFile, System.IO.FileSystemInfo).FullName)
+    cardEditor.ExecuteDialog(Me, CardEditor.CardEditorMode.Editing, card, explorerFile.InnerFile.FullName)
     cardEditor.Dispose()
 
     ' Set the focus so that the file icon will update.
@@ -787,7 +787,7 @@ Public Class Explorer
     ' Decrypt the card.  This may take a short amount of time.
     Dim card As Card
     Try
-      card = Card.Open(CType(explorerFile.InnerFile, System.IO.FileSystemInfo).FullName, Authentication.CurrentKeyCard)
+      card = Card.Open(explorerFile.InnerFile.FullName, Authentication.CurrentKeyCard)
     Catch ex As InvalidKeyCardException
       ' Cannot open the card. The key card is no longer valid. This can happen if the key card was changed 
       ' via the "Change Key Card Password" command, or the card was encrypted with a different key card.

@@ -60,7 +60,7 @@ Public Class Label
         ' Centres the text vertically. For example, a height of 21 and a text height of 14.4
         ' give 6.6, which rounds to 7 and halves to a top of 3. Text taller than the control
         ' gets a negative top.
-        Dim rectangle As New RectangleF(0, CLng(CSng(ClientSize.Height - stringSize.Height)) \ 2, ClientSize.Width, stringSize.Height)
+        Dim rectangle As New RectangleF(0, CLng(ClientSize.Height - stringSize.Height) \ 2, ClientSize.Width, stringSize.Height)
         E.Graphics.DrawString(MyBase.Text, Font, _ForeBrush, rectangle)
     End Sub
 

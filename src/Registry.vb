@@ -37,7 +37,7 @@ Public Class Registry
 				' instance leaves it usable.
 				If Not _IsRoot AndAlso _
 				   CheckHKey() Then
-					If CBool(WinAPI.RegCloseKey(_Handle) = 0) Then
+					If WinAPI.RegCloseKey(_Handle) = 0 Then
 						_Handle = 0
 					Else
 						Throw New ExternalException()
@@ -66,7 +66,7 @@ Public Class Registry
 				Dim Disposition As Integer
 				Key = 0
 				Disposition = 0
-				If CBool(WinAPI.RegCreateKeyEx(_Handle, subkey, 0, Nothing, 0, 0, IntPtr.Zero, Key, Disposition) = 0) Then
+				If WinAPI.RegCreateKeyEx(_Handle, subkey, 0, Nothing, 0, 0, IntPtr.Zero, Key, Disposition) = 0 Then
 					' Key holds the new key's handle. Names are built by appending, so
 					' "\HKEY_LOCAL_MACHINE" and "Software" give
 					' "\HKEY_LOCAL_MACHINE\Software". The new key takes this key's writable
@@ -91,7 +91,7 @@ Public Class Registry
 				' Unlike CreateSubKey, a failed open returns Nothing instead of throwing. The
 				' writable argument only decides whether SetValue is allowed on the returned
 				' wrapper.
-				If CBool(WinAPI.RegOpenKeyEx(_Handle, name, 0, 0, Key) = 0) Then
+				If WinAPI.RegOpenKeyEx(_Handle, name, 0, 0, Key) = 0 Then
 					OpenSubKey = New RegistryKey(Key, _Name & "\" & name, writable, False)
 				Else
 					OpenSubKey = Nothing
@@ -130,7 +130,7 @@ Public Class Registry
 				Size = 0
 				' The first query passes no buffer, to learn the data size. Only
 				' the result 87 falls back to defaultValue.
-				If CBool(WinAPI.RegQueryValueEx(_Handle, name, 0, KeyType, Nothing, Size) = WinAPI.ERROR_INVALID_PARAMETER) Then
+				If WinAPI.RegQueryValueEx(_Handle, name, 0, KeyType, Nothing, Size) = WinAPI.ERROR_INVALID_PARAMETER Then
 					Return defaultValue
 				End If
 				Dim Buffer() As Byte
