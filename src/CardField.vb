@@ -1,5 +1,3 @@
-Imports Jalmetra.CryptoCard.Interop.CoreDll
-
 Public Class CardField
 
 #Region "Members"

@@ -69,8 +69,6 @@ Public Class CommonDialog
     End Sub
 
 #End Region
-#Region " Shared Icon Property "
-#End Region
 #Region " Common Public Properties "
 
     Property BackColor() As Color

@@ -1,5 +1,3 @@
-Imports Jalmetra.CryptoCard.Interop.CoreDll
-
 Partial Class CreateCardDialog
 	Inherits System.Windows.Forms.Form
 

@@ -1465,7 +1465,7 @@ Public Class Explorer
   ''' copied. The root cannot be cut or deleted. Cards cannot be pasted onto, and Find needs a
   ''' folder. The search node only offers closing it.
   ''' </summary>
-  Protected Function UpdateExplorer() As Object
+  Protected Sub UpdateExplorer()
     ' Make a decision based on what is selected.
     ' If nothing is selected then disable most functions.
     If Tree.SelectedNode Is Nothing Then
@@ -1485,7 +1485,7 @@ Public Class Explorer
       ' Set the context menu to nothing.
       Tree.ContextMenu = Nothing
 
-      Exit Function
+      Exit Sub
     End If
 
     ' Check to see if the type of the selected node is a folder.
@@ -1569,7 +1569,7 @@ Public Class Explorer
       Tree.ContextMenu = SearchContextMenu
 
     End If
-  End Function
+  End Sub
 
 #End Region ' End update explorer.
 

@@ -26,7 +26,7 @@ Public Class ExplorerFile
         ' this constructor.
         _InnerCardHeader = CardHeader.OpenHeader(_InnerFile.FullName)
 
-        ' The extension is dropped for display, so "Visa.card" shows as "Visa".
+        ' The extension is dropped for display, so "Visa.ccd" shows as "Visa".
         Text = System.IO.Path.GetFileNameWithoutExtension(_InnerFile.Name)
         ImageIndex = _InnerCardHeader.Template.ImageIndex
         SelectedImageIndex = _InnerCardHeader.Template.ImageIndex

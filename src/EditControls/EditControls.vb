@@ -1,5 +1,3 @@
-Imports Jalmetra.CryptoCard.Interop.CoreDll
-
 Namespace EditControls
 #Region "TextControl"
 	Public Class TextControl
@@ -22,9 +20,6 @@ Namespace EditControls
 
 	Public Class ScrollableTextBox
 		Inherits TextControl
-
-#Region "Members"
-#End Region
 
 		Public Sub New()
 			MyBase.New()

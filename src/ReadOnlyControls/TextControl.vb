@@ -1,5 +1,3 @@
-Imports Jalmetra.CryptoCard.Interop.CoreDll
-
 Namespace ReadOnlyControls
 	Public Class TextControl
 		Inherits Control
@@ -49,14 +47,14 @@ Namespace ReadOnlyControls
 			' are released once.
 			If (Not _Disposed) Then
 				If (disposing) Then
-					' Освобождение управляемых ресурсов
+					' Release the managed resources.
 					_ForeBrush.Dispose()
 					_BorderPen.Dispose()
 					_FocusPen.Dispose()
 				End If
 				_Disposed = True
-				' Освобождение неуправляемых ресурсов
-				MyBase.Dispose(disposing) ' Освобождаем базовый класс
+				' Release the unmanaged resources.
+				MyBase.Dispose(disposing) ' Release the base class.
 			End If
 		End Sub
 
