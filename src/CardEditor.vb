@@ -274,10 +274,7 @@ Public Partial Class CardEditor
         Me._Tab.SuspendLayout = False
         Me._Tab.UpdateLayout()
         Me._Tab.FocusFirstPage()
-        ' A template with no pages, or a page with no fields, leaves nothing to focus.
-        If Me._Tab.CurrentPage IsNot Nothing AndAlso CType(Me._Tab.CurrentPage, Page).FirstField IsNot Nothing Then
-            CType(Me._Tab.CurrentPage, Page).FirstField.Focus()
-        End If
+        Me.FocusFirstField()
     End Sub
 
     ''' <summary>
@@ -298,12 +295,20 @@ Public Partial Class CardEditor
             End If
         Next
         ' Set focus to the first item on the top page so that 
-        ' the user can begin editing immediately. A page with no fields leaves nothing to focus.
+        ' the user can begin editing immediately.
+        Me.FocusFirstField()
+
+        Me._CommonDialog.Update()
+    End Sub
+
+    ''' <summary>
+    ''' Focuses the first field of the current page. A template with no pages, or a page with no
+    ''' fields, leaves nothing to focus.
+    ''' </summary>
+    Protected Sub FocusFirstField()
         If Me._Tab.CurrentPage IsNot Nothing AndAlso CType(Me._Tab.CurrentPage, Page).FirstField IsNot Nothing Then
             CType(Me._Tab.CurrentPage, Page).FirstField.Focus()
         End If
-
-        Me._CommonDialog.Update()
     End Sub
 
     ''' <summary>
